@@ -76,6 +76,16 @@ Public Class BarcodeEngine
 #Region "Construction / Destruction"
 
 #Region "New / Open / Close"
+
+    Public Sub New()
+        cs = New CoreScanner.CCoreScannerClass()
+        scanners = New SortedList(Of Integer, scanner)
+
+        AddHandler cs.BarcodeEvent, AddressOf cs_BarcodeEvent
+        AddHandler cs.PNPEvent, AddressOf cs_GovernorPNPEvent
+        AddHandler cs.ImageEvent, AddressOf cs_ImageEvent
+    End Sub
+
     ''' <summary>
     ''' Returns the number of scanners in the list, not a success flag. Each step runs only if
     ''' the one before it succeeded, so a failed open or registration leaves the list
@@ -117,7 +127,7 @@ Public Class BarcodeEngine
         Try
             ' An exception while building or running the command is logged and counted as
             ' failure.
-            Call cs.ExecCommand(CMDChangeScannerHostMode.OpCode, CMDChangeScannerHostMode.Execute(ScannerID, ScannerMode, Silent, Permanent).ToString, outXML, status)
+            Call cs.ExecCommand(CMDDeviceSwitchHostMode.OpCode, CMDDeviceSwitchHostMode.Execute(ScannerID, ScannerMode, Silent, Permanent).GetXml(), outXML, status)
         Catch ex As Exception
             Logger.Log(Logger.LogLevel.Error, "XML Serialization Error: {0}", ex)
             status = -1
@@ -130,7 +140,7 @@ Public Class BarcodeEngine
     ''' </summary>
     Public Function UpdateScanToConnectImage(ByVal Prot As CMDGetPairingBarcode.Protocol, ByVal dOption As CMDGetPairingBarcode.DefaultOption, ByVal Size As CMDGetPairingBarcode.ImageSize) As Boolean
         Try
-            Call cs.ExecCommand(CMDGetPairingBarcode.OpCode, CMDGetPairingBarcode.Execute(Prot, dOption, Size).ToString, outXML, status)
+            Call cs.ExecCommand(CMDGetPairingBarcode.OpCode, CMDGetPairingBarcode.Execute(Prot, dOption, Size).GetXml(), outXML, status)
         Catch ex As Exception
             Logger.Log(Logger.LogLevel.Error, "XML Serialization Error: {0}", ex)
             status = -1
@@ -181,7 +191,7 @@ Public Class BarcodeEngine
 
     Public Function SetAction(ByVal ScannerId As Integer, ByVal Action As ActionCommand) As Boolean
         Try
-            Call cs.ExecCommand(CMDSetAction.OpCode, CMDSetAction.Execute(ScannerId, Action).ToString, outXML, status)
+            Call cs.ExecCommand(CMDSetAction.OpCode, CMDSetAction.Execute(ScannerId, Action).GetXml(), outXML, status)
         Catch ex As Exception
             Logger.Log(Logger.LogLevel.Error, "XML Serialization Error: {0}", ex)
             status = -1
@@ -201,7 +211,7 @@ Public Class BarcodeEngine
         If connected Then
 
             Try
-                Call cs.ExecCommand(CMDGetDeviceTopology.OpCode, cmd.ToString, outXML, status)
+                Call cs.ExecCommand(CMDGetDeviceTopology.OpCode, cmd.GetXml(), outXML, status)
                 topology = XmlDeserialize(Of ScannerTopology)(outXML)
                 ' The list is cleared and rebuilt, and a connected event is raised for every
                 ' scanner, including ones already known. A duplicate ScannerID makes Add
@@ -373,9 +383,9 @@ Public Class BarcodeEngine
             ev = XmlDeserialize(Of ScannerPNPEvent)(pnpData)
             If Not ev Is Nothing Then
                 For Each scnr As scanner In ev.EventData.scanners
-                    RaiseEvent ScannerConnectionChange(scnr, ev.EventData.Connected)
+                    RaiseEvent ScannerConnectionChange(scnr, ev.EventData.IsConnected)
 
-                    If ev.EventData.Connected Then
+                    If ev.EventData.IsConnected Then
                         If scanners.ContainsKey(scnr.ScannerID) Then
                             scanners(scnr.ScannerID) = scnr
                         Else

@@ -5,6 +5,8 @@ Imports System.Xml.Serialization
 ''' </summary>
 Public Class CMDDeviceSwitchHostMode
 
+    Public Const OpCode As Integer = 6200
+
     ''' <summary>
     ''' swtich to IBM 4683 USB HID format
     ''' </summary>
@@ -73,6 +75,10 @@ Public Class CMDDeviceSwitchHostMode
         SilentSwitch = Silent
         PermChange = Permanent
     End Sub
+
+    Public Shared Function Execute(ByVal ScannerId As Int32, ByVal HostMode As USBHostMode, ByVal Silent As Boolean, ByVal Permanent As Boolean) As CMDDeviceSwitchHostMode
+        Return New CMDDeviceSwitchHostMode(ScannerId, HostMode, Silent, Permanent)
+    End Function
 
     Private Function GetUsbHostString(ByVal input As USBHostMode) As String
         Select Case input

@@ -1,5 +1,7 @@
 Public Class CMDGetPairingBarcode
 
+    Public Const OpCode As Integer = 1005
+
     Private Const CommandAttributeValue As Integer = 3
 
     Public prot As Protocol
@@ -16,6 +18,10 @@ Public Class CMDGetPairingBarcode
         Me.size = size
 
     End Sub
+
+    Public Shared Function Execute(ByVal prot As Protocol, ByVal dOption As DefaultOption, ByVal size As ImageSize) As CMDGetPairingBarcode
+        Return New CMDGetPairingBarcode(prot, dOption, size)
+    End Function
 
     ''' <summary>
     ''' The member values are the numbers sent to the scanner, not positions, so adding or

@@ -3,6 +3,12 @@ Imports System.Xml.Serialization
 <XmlRoot("inArgs")>
 Public Class CMDGetDeviceTopology
 
+    Public Const OpCode As Integer = 5006
+
+    Public Shared Function Execute() As CMDGetDeviceTopology
+        Return New CMDGetDeviceTopology()
+    End Function
+
     Public Function GetXml() As String
         ' Returns the stored XML text as is. No field of this class goes into it.
         Return EmbeddedResources.EmbeddedStringReader.ReadString(1226)
@@ -12,6 +18,12 @@ End Class
 
 <XmlRoot("inArgs")>
 Public Class CMDRegisterForEvents
+
+    Public Const OpCode As Integer = 1001
+
+    Public Shared Function Execute() As CMDRegisterForEvents
+        Return New CMDRegisterForEvents()
+    End Function
 
     ''' <summary>
     ''' Each string is written as its own arg-int element.

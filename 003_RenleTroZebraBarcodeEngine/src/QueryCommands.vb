@@ -17,10 +17,15 @@ Public Class CMDScannerID
         Me.scannerID = ScannerID
     End Sub
 
+    Public Shared Function Execute(ByVal ScannerID As Integer) As CMDScannerID
+        Return New CMDScannerID(ScannerID)
+    End Function
+
 End Class
 
 Public Class CMDSetAction
 
+    Public Const OpCode As Integer = 6000
 
     Public scannerID As Integer
 
@@ -38,6 +43,10 @@ Public Class CMDSetAction
         Me.scannerID = ScannerId
         Me.Action = Action
     End Sub
+
+    Public Shared Function Execute(ByVal ScannerId As Integer, ByVal Action As ActionCommand) As CMDSetAction
+        Return New CMDSetAction(ScannerId, Action)
+    End Function
 
     Public Function GetXml() As String
         ' Format arguments {0} and {1} receive the scanner ID and the action's integer value,
