@@ -12,6 +12,7 @@ Public Class CALVENEX96
   Inherits MelleLioTag
   Implements IComparable(Of CALVENEX96)
   Implements IEquatable(Of CALVENEX96)
+  Implements IAWCTag
 
 #Region "Constants"
   Public Const NumBits As Integer = 96
@@ -274,7 +275,7 @@ Public Class CALVENEX96
   End Property
 
   ' SUMMARY: Item Manufacturer Reference Number
-  Public Property ItemNumber() As String
+  Public Property ItemNumber() As String Implements IAWCTag.ItemNumber
     Get
       Return GetStringBitRange("ItemNumber", 32, 4, AddressOf DecodeItemNumber)
     End Get
@@ -401,7 +402,7 @@ Public Class CALVENEX96
     End Get
   End Property
 
-  Public ReadOnly Property ItemData() As String
+  Public ReadOnly Property ItemData() As String Implements IAWCTag.ItemDescription
     Get
       Return $"{ProcCode}.{ItemNumber}.{ProcCodeCheck}"
     End Get
@@ -594,7 +595,7 @@ Public Class CALVENEX96
 
   Public Shared Function ParseTagEncodingURI(Uri As String) As CALVENEX96
     If Regex.IsMatch(Uri, UriRegexPatternTagShort) Then
-      Uri = UriRegexPatternPrefix & Uri
+      Uri = "urn:mellelio:tag:" & Uri
     End If
 
     ' Only the prefix is matched without regard to case. The body is matched case-sensitively, so
