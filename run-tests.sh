@@ -5,7 +5,7 @@ cd "$(dirname "$0")"
 dotnet build CabineTRACK.sln -nologo -v q || exit 1
 runner="${NUGET_PACKAGES:-$HOME/.nuget/packages}/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
 mkdir -p TestResults
-xvfb-run -a mono "$runner" tests/bin/Debug/net48/Tests.dll -noshadow -xml TestResults/results.xml
+MONO_IOMAP=all xvfb-run -a mono "$runner" tests/bin/Debug/net48/Tests.dll -noshadow -xml TestResults/results.xml
 counts=$(grep -o '<assembly [^>]*>' TestResults/results.xml | head -n 1)
 passed=$(echo "$counts" | sed -n 's/.* passed="\([0-9]*\)".*/\1/p')
 failed=$(echo "$counts" | sed -n 's/.* failed="\([0-9]*\)".*/\1/p')

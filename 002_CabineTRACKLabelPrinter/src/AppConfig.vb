@@ -22,6 +22,10 @@ Public Class AppConfig
 		SetDefaults()
 	End Sub
 
+	Public Shared Function CreateConfiguration() As AppConfig
+		Return New AppConfig()
+	End Function
+
 #Region "RG900"
 
 	Private Const DefaultInstalledResourceCode As String = "VszE3PyWU0sG/AwIowG+JPE7SRSE1dmElTzA26m7uJo="
@@ -33,6 +37,7 @@ Public Class AppConfig
 	Private Const DefaultRG900_TxPower_dBm As Double = 21
 
 	Public Property RG900_SerialNumber As String
+	Public Property RG900_BvsSQLSerialNumber As String
 
 	Public Property RG900_Antenna As Byte
 
@@ -42,6 +47,43 @@ Public Class AppConfig
 
 	Public Property PrinterIPAddress As String
 	Private Const DefaultPrinterIpAddress As String = "172.16.0.5"
+
+#Region "Label Printer"
+
+	Public Property PrinterColorMode As Byte
+	Public Property PrinterColors As Byte
+	Public Property PrinterColorOnResidue As Byte
+	Public Property AITooFast As Boolean
+
+#End Region
+
+#Region "M5e"
+
+	Public Property M5eReaderUri As String
+	Private Const DefaultM5eReaderUri As String = "tmr:///COM1"
+
+	Public Property M5eConnectAutomatically As Boolean
+	Private Const DefaultM5eConnectAutomatically As Boolean = True
+
+	''' <summary>
+	''' Antenna numbers separated by commas.
+	''' </summary>
+	Public Property M5eAllowedAntennas As String
+	Private Const DefaultM5eAllowedAntennas As String = "1"
+
+	Public Property M5eLogLevel As RenleTro.Logger.LogLevel
+	Public Property M5e_LP_Password As String
+	Public Property PrintVolts As Double
+
+#End Region
+
+	Public Property LogLevel As RenleTro.Logger.LogLevel
+	Public Property CWSCommLogLevel As RenleTro.Logger.LogLevel
+
+	''' <summary>
+	''' Cyphered form of the password that opens the options with master configuration.
+	''' </summary>
+	Public Property ConfigurationPassword As String
 
 #Region "CALVENEX96"
 
@@ -157,6 +199,16 @@ Public Class AppConfig
 		RG900_TxPower_dBm = DefaultRG900_TxPower_dBm
 
 		PrinterIPAddress = DefaultPrinterIpAddress
+
+		' M5e
+		M5eReaderUri = DefaultM5eReaderUri
+		M5eConnectAutomatically = DefaultM5eConnectAutomatically
+		M5eAllowedAntennas = DefaultM5eAllowedAntennas
+		M5eLogLevel = RenleTro.Logger.LogLevel.Info
+		M5e_LP_Password = ""
+		LogLevel = RenleTro.Logger.LogLevel.Info
+		CWSCommLogLevel = RenleTro.Logger.LogLevel.Info
+		ConfigurationPassword = ""
 
 		' CALVENEX96
 		LabelTagUMIBitSet = DefaultLabelTagUMIBitSet

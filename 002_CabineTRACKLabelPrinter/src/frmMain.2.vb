@@ -26,7 +26,7 @@ Partial Public Class frmMain
     ''' The order matters: the run is built from _currentRecord, then the tag manager is configured
     ''' from it, before the first label is printed at the end of loading.
     ''' </summary>
-    Private Sub OnFormLoad(sender As Object, e As EventArgs)
+    Private Sub OnFormLoad(sender As Object, e As EventArgs) Handles btnPrintStart.Click
         _currentRun = SingletonHolder1393.InvokeStatic(_currentRecord, GorseHolder.InvokeStatic(SingletonHolder1112.Invoke(SingletonHolder134.Invoke(Me))))
         DisablePrintControls()
         ServiceHolder31.Invoke(_tagManager, SingletonHolder097.Invoke(_currentRun))
@@ -44,7 +44,7 @@ Partial Public Class frmMain
         UpdateControlButtons()
     End Sub
 
-    Private Sub OnPrintLevelClick(sender As Object, e As EventArgs)
+    Private Sub OnPrintLevelClick(sender As Object, e As EventArgs) Handles btnPrintPause.Click
         Dim level As PrintingLevel = _printingLevel
         ' This switches between two printing levels. Printing resumes only when switching into the
         ' second one.
@@ -113,7 +113,7 @@ Partial Public Class frmMain
                 ' The count is raised before the completion check below, so the label that
                 ' finishes the run is included in the total.
                 _currentRun.PrintedQty += EmbeddedData.ReadInt32(2808)
-                Dim tag As CALVENEX128
+                Dim tag As CALVENEX96
                 PrismHolder.Invoke(SingletonHolder0052.Invoke(Me), _currentRun.PrintedQty)
                 LedgeHolder.Invoke(StatusControlHolder.Invoke(Me), SingletonHolder41.InvokeStatic())
                 ' The tag is parsed after the label has already been counted. If parsing returns

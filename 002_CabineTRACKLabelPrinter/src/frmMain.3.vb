@@ -162,10 +162,10 @@ Partial Public Class frmMain
             status = status & String.Format("Last Observation Order #{0}", orderNumber)
         End If
 
-        coreStatusLabel2.Text = status
+        lblCoreStatus.Text = status
         ' Green on white means broadcasting, and red on a transparent background means queuing.
-        coreStatusLabel2.BackColor = If(Actively, Color.White, Color.Transparent)
-        coreStatusLabel2.ForeColor = If(Actively, Color.Green, Color.Red)
+        lblCoreStatus.BackColor = If(Actively, Color.White, Color.Transparent)
+        lblCoreStatus.ForeColor = If(Actively, Color.Green, Color.Red)
     End Sub
 
     Private Sub OnShiftChanged(manager As ShiftManager)
@@ -182,20 +182,20 @@ Partial Public Class frmMain
     Private Sub ShowShiftInfo()
         ' This needs _shiftManager to be set before any shift change or display call reaches here.
         Dim shiftNumber As Integer = _shiftManager.CurrentShift
-        currentShiftLabel2.Text = String.Format("Shift {0} - {1}", shiftNumber.ToString(), _shiftManager.ShiftStart)
+        lblCurrentShift.Text = String.Format("Shift {0} - {1}", shiftNumber.ToString(), _shiftManager.ShiftStart)
     End Sub
 
     Private Sub ProcessTags(tags As List(Of RFIDTag))
         Dim resultColor As Color = Color.Transparent
         Dim increment As Integer = 0
-        validateFullTagDataLabel2.Text = Nothing
-        validateItemDescriptionLabel2.Text = Nothing
+        lblValidateFullTagData.Text = Nothing
+        lblValidateItemDescription.Text = Nothing
 
         ' When several tags are in the field, the read can't be tied to one label, so it shows red
         ' but changes neither count. An empty list only clears the labels and resets the colour.
         If tags.Count > 1 Then
             Dim tagCount As Integer = tags.Count
-            validateFullTagDataLabel2.Text = String.Format("{0} tags in field", tagCount.ToString())
+            lblValidateFullTagData.Text = String.Format("{0} tags in field", tagCount.ToString())
             resultColor = Color.Red
         ElseIf tags.Count = 1 Then
             Dim tag As RFIDTag = tags(0)
@@ -209,13 +209,13 @@ Partial Public Class frmMain
 
             Dim calvenexTag As IAWCTag = TryCast(tag.EPCData, IAWCTag)
             If calvenexTag Is Nothing Then
-                validateFullTagDataLabel2.Text = "Unrecognized tag"
+                lblValidateFullTagData.Text = "Unrecognized tag"
                 resultColor = Color.Red
                 ' A tag whose data is not an IAWCTag counts as a fail, once per EPC.
                 _batchCount += increment
             Else
-                validateItemDescriptionLabel2.Text = calvenexTag.ItemDescription
-                validateFullTagDataLabel2.Text = calvenexTag.ItemNumber
+                lblValidateItemDescription.Text = calvenexTag.ItemDescription
+                lblValidateFullTagData.Text = calvenexTag.ItemNumber
                 ' A pass needs an exact, case-sensitive match between the tag's item number and
                 ' the item being printed.
                 If calvenexTag.ItemNumber = _currentText Then
@@ -229,9 +229,9 @@ Partial Public Class frmMain
         End If
 
         ' The fail count is shown from _batchCount.
-        validatePassCountLabel2.Text = _printedCount.ToString()
-        validateFailCountLabel2.Text = _batchCount.ToString()
-        validationScanTab.BackColor = resultColor
+        lblValidatePassCount.Text = _printedCount.ToString()
+        lblValidateFailCount.Text = _batchCount.ToString()
+        tbpValidationScan.BackColor = resultColor
     End Sub
 
 End Class

@@ -21,22 +21,22 @@ Partial Public Class frmMain
             CurrentPassword = _readerControl.Password
         End If
 
-        readerStatusLabel2.Text = RFID_ADMIN_PASS_LBL & CurrentPassword
-        readerStatusLabel2.ForeColor = If(Connected, Color.White, Color.Black)
-        readerStatusLabel2.BackColor = If(Connected, Color.Green, Color.Red)
+        lblReaderStatus.Text = RFID_ADMIN_PASS_LBL & CurrentPassword
+        lblReaderStatus.ForeColor = If(Connected, Color.White, Color.Black)
+        lblReaderStatus.BackColor = If(Connected, Color.Green, Color.Red)
     End Sub
 
-    Private Sub ShowPrintMenu(sender As Object, e As EventArgs)
+    Private Sub ShowPrintMenu(sender As Object, e As EventArgs) Handles btnMenu.Click
         ' The point is the button's bottom-left corner, turned into screen coordinates so the menu
         ' drops below the button.
-        contextMenuStrip.Show(menuButton2.PointToScreen(New Point(0, menuButton2.Height)), ToolStripDropDownDirection.BelowLeft)
+        cmsMenu.Show(btnMenu.PointToScreen(New Point(0, btnMenu.Height)), ToolStripDropDownDirection.BelowLeft)
     End Sub
 
     Private Sub OnMenuItemClick(sender As Object, e As EventArgs)
         SetupDBTables(Me)
     End Sub
 
-    Private Sub OnFormLoad2(sender As Object, e As EventArgs)
+    Private Sub OnFormLoad2(sender As Object, e As EventArgs) Handles mnuOptions.Click
         Dim IsCancelled As Boolean = False
         ' A wrong password does not stop the options dialog; it opens with master configuration
         ' disabled.
@@ -48,29 +48,29 @@ Partial Public Class frmMain
         Using frmOptionsInst As New frmOptions(ConfigureMasterEnabled = True)
             ' Snapshot the settings before the dialog so changes can be detected once it closes.
             Dim VolPrintDir As Double = App.Configuration.PrintVolts
-            Dim PrinterName As String = App.Configuration.PrinterName
+            Dim PrinterName As String = App.Configuration.PrinterIPAddress
             Dim PrinterCol As Byte = App.Configuration.PrinterColorMode
             Dim Colors As Byte = App.Configuration.PrinterColors
             Dim ColorResid As Byte = App.Configuration.PrinterColorOnResidue
             Dim AITooFast As Boolean = App.Configuration.AITooFast
-            Dim AITIntFast As TimeSpan = App.Configuration.AITimeIntervalFast
-            Dim AITIntMed As TimeSpan = App.Configuration.AITimeIntervalMedium
-            Dim AITIntSlow As TimeSpan = App.Configuration.AITimeIntervalSlow
+            Dim AITIntFast As TimeSpan = App.Configuration.Shift1StartTime
+            Dim AITIntMed As TimeSpan = App.Configuration.Shift2StartTime
+            Dim AITIntSlow As TimeSpan = App.Configuration.Shift3StartTime
 
             Dim Result = frmOptionsInst.ShowDialog()
 
             ' The printer is reinitialised and reconnected only when its name changed.
-            If App.Configuration.PrinterName <> PrinterName Then
+            If App.Configuration.PrinterIPAddress <> PrinterName Then
                 Dim Disconnected As Boolean = _printer.Disconnect(0)
-                _printer.InitializePrinter(App.Configuration.PrinterName)
+                _printer.InitializePrinter(App.Configuration.PrinterIPAddress)
                 _printer.Connect()
             End If
 
             ' A changed interval rebuilds the shift schedule. The TagManager is built after the
             ' new ShiftManager, so it uses the new schedule.
-            If App.Configuration.AITimeIntervalFast <> AITIntFast OrElse App.Configuration.AITimeIntervalMedium <> AITIntMed OrElse App.Configuration.AITimeIntervalSlow <> AITIntSlow Then
-                _shiftManager = New ShiftManager(App.Configuration.AITimeIntervalFast, App.Configuration.AITimeIntervalMedium, App.Configuration.AITimeIntervalSlow)
-                AddHandler _shiftManager.ShiftChange, AddressOf OnShiftChanged
+            If App.Configuration.Shift1StartTime <> AITIntFast OrElse App.Configuration.Shift2StartTime <> AITIntMed OrElse App.Configuration.Shift3StartTime <> AITIntSlow Then
+                _shiftManager = New ShiftManager(App.Configuration.Shift1StartTime, App.Configuration.Shift2StartTime, App.Configuration.Shift3StartTime)
+                AddHandler _shiftManager.OnShiftChange, AddressOf OnShiftChanged
                 ShowShiftInfo()
                 _tagManager = New TagManager(_shiftManager)
             Else
@@ -118,7 +118,7 @@ Partial Public Class frmMain
         Using FrmEnterPass As New frmEnterPassword
             Dim FPR = FrmEnterPass.ShowDialog()
             If FPR = System.Windows.Forms.DialogResult.OK Then
-                If clsCypherControl.GetCypheredString(FrmEnterPass.Password) = EncryptedValidPassword Then
+                If Security.EncryptStringSHA256(FrmEnterPass.Password) = EncryptedValidPassword Then
                     Result = True
                 Else
                     MessageBox.Show(InvalidPasswordText, InvalidPasswordTitle, MessageBoxButtons.OK, MessageBoxIcon.Stop)
@@ -131,16 +131,16 @@ Partial Public Class frmMain
         Return Result
     End Function
 
-    Private Sub OnTabPageChanged(sender As Object, e As DevExpress.XtraTab.TabPageChangedEventArgs)
+    Private Sub OnTabPageChanged(sender As Object, e As DevExpress.XtraTab.TabPageChangedEventArgs) Handles XtraTabControl1.SelectedPageChanged
         ' Stops the blinking and clears any highlight left on the newly selected tab.
-        scanningIconTimer2.Enabled = False
+        tmrUpdateScanningIcon.Enabled = False
 
-        If mainTabControl2.SelectedTabPageIndex = 0 Then
-            printLabelsTab2.Appearance.Header.BackColor = Nothing
-            printLabelsTab2.Appearance.Header.BackColor2 = Nothing
+        If XtraTabControl1.SelectedTabPageIndex = 0 Then
+            tbpPrintLabels.Appearance.Header.BackColor = Nothing
+            tbpPrintLabels.Appearance.Header.BackColor2 = Nothing
         Else
-            validationScanTab.Appearance.Header.BackColor = Nothing
-            validationScanTab.Appearance.Header.BackColor2 = Nothing
+            tbpValidationScan.Appearance.Header.BackColor = Nothing
+            tbpValidationScan.Appearance.Header.BackColor2 = Nothing
         End If
     End Sub
 
@@ -148,22 +148,22 @@ Partial Public Class frmMain
     ''' Each call flips the selected tab between red and its default colours, so repeated calls make
     ''' it blink. Index 0 is the print labels tab; any other index is the validation tab.
     ''' </summary>
-    Private Sub UpdateTabColors(sender As Object, e As EventArgs)
-        If mainTabControl2.SelectedTabPageIndex = 0 Then
-            If printLabelsTab2.Appearance.Header.BackColor = Color.Red Then
-                printLabelsTab2.Appearance.Header.BackColor = Nothing
-                printLabelsTab2.Appearance.Header.BackColor2 = Nothing
+    Private Sub UpdateTabColors(sender As Object, e As EventArgs) Handles tmrUpdateScanningIcon.Tick
+        If XtraTabControl1.SelectedTabPageIndex = 0 Then
+            If tbpPrintLabels.Appearance.Header.BackColor = Color.Red Then
+                tbpPrintLabels.Appearance.Header.BackColor = Nothing
+                tbpPrintLabels.Appearance.Header.BackColor2 = Nothing
             Else
-                printLabelsTab2.Appearance.Header.BackColor = Color.Red
-                printLabelsTab2.Appearance.Header.BackColor2 = Color.DarkRed
+                tbpPrintLabels.Appearance.Header.BackColor = Color.Red
+                tbpPrintLabels.Appearance.Header.BackColor2 = Color.DarkRed
             End If
         Else
-            If validationScanTab.Appearance.Header.BackColor = Color.Red Then
-                validationScanTab.Appearance.Header.BackColor = Nothing
-                validationScanTab.Appearance.Header.BackColor2 = Nothing
+            If tbpValidationScan.Appearance.Header.BackColor = Color.Red Then
+                tbpValidationScan.Appearance.Header.BackColor = Nothing
+                tbpValidationScan.Appearance.Header.BackColor2 = Nothing
             Else
-                validationScanTab.Appearance.Header.BackColor = Color.Red
-                validationScanTab.Appearance.Header.BackColor2 = Color.DarkRed
+                tbpValidationScan.Appearance.Header.BackColor = Color.Red
+                tbpValidationScan.Appearance.Header.BackColor2 = Color.DarkRed
             End If
         End If
     End Sub
@@ -245,6 +245,8 @@ Partial Public Class frmMain
         Idle = 0
         LabelPrinting = 1
         ValidateReadTags = 2
+        Disconnected = -1
+        Detection = ValidateReadTags
     End Enum
 
 End Class

@@ -46,11 +46,11 @@ Partial Public Class frmMain
     Protected Overrides Sub OnLoad(ByVal e As EventArgs)
         MyBase.OnLoad(e)
 
-        lblSoftwareVersion.Text = String.Format(Texts.VersionLabelText, My.Application.Info.Version.ToString)
+        lblVersion.Text = String.Format(Texts.VersionLabelText, My.Application.Info.Version.ToString)
 
         'Set logging level
-        Logger.Logger.Level = LogLevel.FromLogLevel(Configuration.LogLevel)
-        Logger.Logger.Level = LogLevel.FromLogLevel(Configuration.CWSCommLogLevel)
+        RenleTro.Logger.Level = App.Configuration.LogLevel
+        RenleTro.Logger.Level = App.Configuration.CWSCommLogLevel
 
         Call UpdateStatusLabel()
         Call UpdateStatusLabels()
@@ -80,7 +80,7 @@ Partial Public Class frmMain
         _runNumberValidator = New FormValidator
 
         AddHandler _runNumberValidator.ControlValidated, AddressOf OnControlValidated
-        Call _runNumberValidator.AddControl(txtRunNumber, Nothing, AddressOf ValidateRunNumber)
+        Call _runNumberValidator.AddControl(txtPrintRunNumber, Nothing, AddressOf ValidateRunNumber)
 
         _pendingLabels = New List(Of String)
 
@@ -99,7 +99,7 @@ Partial Public Class frmMain
         _primaryValidator = New FormValidator
 
         AddHandler _primaryValidator.ControlValidated, AddressOf OnValidationFormControlValidated
-        Call _primaryValidator.AddControl(txtValidationRunNumber, Nothing, AddressOf ValidateValidationRunNumber)
+        Call _primaryValidator.AddControl(txtValidateRunNumber, Nothing, AddressOf ValidateValidationRunNumber)
 
         ' The client is created from the app configuration together with this computer's name.
         _coreClient = CoreClientControl.FromAppConfig(App.Configuration, Environment.MachineName)
@@ -127,10 +127,10 @@ Partial Public Class frmMain
     Protected Function ValidateRunNumber(Ctrl As Control) As Boolean
         ' Clear the previous run's details first, so any failed check leaves the fields blank
         ' instead of showing the last run.
-        txtCurrentRunNumber.Text = Nothing
-        lblCurrentAssySize.Text = Nothing
-        lblCurrentAssyPanelSize.Text = Nothing
-        lblCurrentAssyProcessCode.Text = Nothing
+        lblPrintItemNumber.Text = Nothing
+        txtPrintQty.Text = Nothing
+        lblPrintPanelSize.Text = Nothing
+        lblPrintProcessCode.Text = Nothing
 
         If Not String.IsNullOrEmpty(Ctrl.Text) Then
             Dim s As String = Trim(Ctrl.Text)
@@ -144,16 +144,16 @@ Partial Public Class frmMain
                 ' _currentRecord is filled by this call and is only read when the lookup returns
                 ' True.
                 If _coreClient.TryGetRunInfo(s, _currentRecord, NestCodeFound, TargetLastSeen) Then
-                    txtCurrentRunNumber.Text = _currentRecord.ItemNumber
-                    lblCurrentAssySize.Text = _currentRecord.Quantity.ToString
-                    lblCurrentAssyPanelSize.Text = String.Format(Texts.PanelSizeLabelFormattedTextLong, _currentRecord.PanelWidthASCII, _currentRecord.PanelLengthASCII)
+                    lblPrintItemNumber.Text = _currentRecord.ItemNumber
+                    txtPrintQty.Text = _currentRecord.Quantity.ToString
+                    lblPrintPanelSize.Text = String.Format(Texts.PanelSizeLabelFormattedTextLong, _currentRecord.PanelWidthASCII, _currentRecord.PanelLengthASCII)
 
                     ' Codes outside ProcessCodes fall through to the raw number, so an unknown
                     ' code is still shown rather than a name being invented.
-                    If System.Enum.IsDefined(GetType(CALVENEX.ProcessCodes), CByte(_currentRecord.ProcessCode)) Then
-                        lblCurrentAssyProcessCode.Text = String.Format(Texts.ProcessCodeLabelFormattedText, _currentRecord.ProcessCode.ToString, CType(CByte(_currentRecord.ProcessCode), CALVENEX.ProcessCodes).ToString)
+                    If System.Enum.IsDefined(GetType(CALVENEX96.ProcessCodes), CByte(_currentRecord.ProcessCode)) Then
+                        lblPrintProcessCode.Text = String.Format(Texts.ProcessCodeLabelFormattedText, _currentRecord.ProcessCode.ToString, CType(CByte(_currentRecord.ProcessCode), CALVENEX96.ProcessCodes).ToString)
                     Else
-                        lblCurrentAssyProcessCode.Text = _currentRecord.ProcessCode.ToString
+                        lblPrintProcessCode.Text = _currentRecord.ProcessCode.ToString
                     End If
                     Return True
                 Else

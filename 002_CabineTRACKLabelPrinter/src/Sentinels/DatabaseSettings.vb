@@ -23,9 +23,9 @@ Module DatabaseSettings
 
         ' Reading App.Configuration runs App's shared constructor first, so settings are loaded or
         ' reset before use.
-        Return GetConnectionString(App.Configuration.DatabaseServer, App.Configuration.DatabaseName,
-                                   App.Configuration.DatabaseWindowsAuthentication,
-                                   App.Configuration.DatabaseUserAccount, App.Configuration.DatabaseUserPassword)
+        Return GetConnectionString(App.Configuration.SQLDataSource, App.Configuration.SQLInitialCatalog,
+                                   App.Configuration.SQLIntegratedSecurity,
+                                   App.Configuration.SQLUser, App.Configuration.SQLPassword)
 
     End Function
 
