@@ -32,7 +32,9 @@ Public Class CALVENEX96Tests
     Assert.Contains("MfrCode", ex.Message)
     Dim Tag As CALVENEX96 = Nothing
     Assert.False(TryParseTagEncodingURI("urn:mellelio:tag:calvenex-96:0.1.X12345678901.1.2.5.3.2010-03-15.2.100", Tag))
-    Assert.False(TryParseTagEncodingURI("calvenex-96:0.1.X12345678901.1.2.5.3.2010-03-15.2.100", Tag))
+    ' The short form is read as the full one, so it fails at the same field.
+    Assert.Contains("ItemNumber", Assert.Throws(Of EPCFieldInvalidException)(
+        Function() ParseTagEncodingURI("calvenex-96:0.1.X12345678901.1.2.5.3.2010-03-15.2.100")).Message)
 
     Tag = Hex(TagHex)
     Assert.Equal(ProcessCodes.Stained, Tag.ProcCode)
