@@ -385,7 +385,7 @@ Public Class LabelPrinterTests
         other.Ui(Sub() other.Form.mnuExit.PerformClick())
         Window.WaitFor(Function() other.Form.IsDisposed)
         Assert.False(printer.IsConnected)
-        Assert.False(other.Field(Of RenleTro.RFID.ThingMagic.M5eControl)("_readerControl").IsConnected)
+        Assert.False(other.Field(Of RenleTro.RFID.ThingMagic.M5eControl)("_readerControl").IsReaderSet)
     End Sub
 #End Region
 

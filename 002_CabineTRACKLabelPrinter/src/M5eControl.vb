@@ -80,12 +80,6 @@ Namespace Global.RenleTro.RFID.ThingMagic
             End Get
         End Property
 
-        Public ReadOnly Property IsConnected As Boolean
-            Get
-                Return IsReaderSet
-            End Get
-        End Property
-
         Public Sub Connect()
             _connectWanted = True
         End Sub

@@ -25,7 +25,7 @@ Partial Public Class frmMain
 #Region "Control States"
     Private ReadOnly Property IsReaderConnected As Boolean
         Get
-            Return _readerControl IsNot Nothing AndAlso _readerControl.IsConnected
+            Return _readerControl IsNot Nothing AndAlso _readerControl.IsReaderSet
         End Get
     End Property
 
