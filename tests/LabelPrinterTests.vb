@@ -124,10 +124,10 @@ Public Class StationFixture
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
+        Station.Ui(Sub() Station.Form.Close())
         For Each standIn As Process In {Core, Printer}
             If Not standIn.HasExited Then standIn.Kill()
         Next
-        Station.Ui(Sub() Station.Form.Close())
     End Sub
 End Class
 

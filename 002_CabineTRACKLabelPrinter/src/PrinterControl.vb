@@ -106,28 +106,32 @@ Public Class PrinterControl
 
     Public Overrides Sub Run()
         Do Until StopRequested.WaitOne(0)
-            If Not IsConnected Then
+            Dim client As TcpClient
+            SyncLock _lock
+                client = _client
+            End SyncLock
+            If client Is Nothing Then
                 If _connectWanted Then TryConnect()
                 StopRequested.WaitOne(1000)
                 Continue Do
             End If
 
             Dim label As String = Nothing
-            If _labels.TryTake(label, 200) Then
-                Try
+            Try
+                If _labels.TryTake(label, 200) Then
                     RaiseEvent StatusChanged(Me, CtrlState.Printing)
-                    Dim reply As String = SendLabel(label)
+                    Dim reply As String = SendLabel(client, label)
                     RaiseEvent LabelPrinted(Me, reply IsNot Nothing, reply)
                     If _labels.Count = 0 Then RaiseEvent PrintQueueEmpty(Me)
                     RaiseEvent StatusChanged(Me, CtrlState.Connected)
-                Catch ex As Exception When TypeOf ex Is IOException OrElse TypeOf ex Is SocketException OrElse TypeOf ex Is ObjectDisposedException
-                    RenleTro.Logger.Log(RenleTro.Logger.LogLevel.Error, "Printer connection lost: {0}", ex.Message)
-                    RaiseEvent LabelPrinted(Me, False, Nothing)
+                ElseIf ConnectionDropped(client) Then
                     CloseConnection()
-                End Try
-            ElseIf ConnectionDropped() Then
+                End If
+            Catch ex As Exception When TypeOf ex Is IOException OrElse TypeOf ex Is SocketException OrElse TypeOf ex Is ObjectDisposedException OrElse TypeOf ex Is InvalidOperationException
+                RenleTro.Logger.Log(RenleTro.Logger.LogLevel.Error, "Printer connection lost: {0}", ex.Message)
+                If label IsNot Nothing Then RaiseEvent LabelPrinted(Me, False, Nothing)
                 CloseConnection()
-            End If
+            End Try
         Loop
         CloseConnection()
     End Sub
@@ -163,11 +167,11 @@ Public Class PrinterControl
     End Function
 
     ''' <summary>
-    ''' A closed socket reads as readable with no data.
+    ''' A closed socket reads as readable with no data; one closed from another thread has none.
     ''' </summary>
-    Private Function ConnectionDropped() As Boolean
-        Dim socket As Socket = _client.Client
-        Return socket.Poll(0, SelectMode.SelectRead) AndAlso socket.Available = 0
+    Private Shared Function ConnectionDropped(ByVal Client As TcpClient) As Boolean
+        Dim socket As Socket = Client.Client
+        Return socket Is Nothing OrElse (socket.Poll(0, SelectMode.SelectRead) AndAlso socket.Available = 0)
     End Function
 
     Private Shared Sub Write(ByVal Client As TcpClient, ByVal ZPL As String)
@@ -179,11 +183,11 @@ Public Class PrinterControl
     ''' Sends one label. A label that writes RFID data is answered by the printer with one line
     ''' about the data written; Nothing when no answer comes in time.
     ''' </summary>
-    Private Function SendLabel(ByVal ZPL As String) As String
-        Write(_client, ZPL)
+    Private Shared Function SendLabel(ByVal Client As TcpClient, ByVal ZPL As String) As String
+        Write(Client, ZPL)
         If Not ZPL.Contains("^RFW") Then Return ""
         Try
-            Return New StreamReader(_client.GetStream(), Text.Encoding.ASCII).ReadLine()
+            Return New StreamReader(Client.GetStream(), Text.Encoding.ASCII).ReadLine()
         Catch ex As IOException
             Return Nothing
         End Try
