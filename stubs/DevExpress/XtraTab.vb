@@ -9,8 +9,6 @@ Namespace XtraTab
     Public Class XtraTabControl
         Inherits TabControl
 
-        Private _prevPage As XtraTabPage
-
         Public Event SelectedPageChanged(ByVal sender As Object, ByVal e As TabPageChangedEventArgs)
 
         Public Sub New()
@@ -26,14 +24,9 @@ Namespace XtraTab
             End Set
         End Property
 
-        Protected Overrides Sub OnDeselected(ByVal e As TabControlEventArgs)
-            MyBase.OnDeselected(e)
-            _prevPage = TryCast(e.TabPage, XtraTabPage)
-        End Sub
-
         Protected Overrides Sub OnSelectedIndexChanged(ByVal e As EventArgs)
             MyBase.OnSelectedIndexChanged(e)
-            RaiseEvent SelectedPageChanged(Me, New TabPageChangedEventArgs(_prevPage, TryCast(SelectedTab, XtraTabPage)))
+            RaiseEvent SelectedPageChanged(Me, New TabPageChangedEventArgs())
         End Sub
 
         ' A page whose header colour is set is painted in that colour, otherwise in the default.
@@ -83,7 +76,6 @@ Namespace XtraTab
     Public Class HeaderAppearance
         Private ReadOnly _page As XtraTabPage
         Private _backColor As Color
-        Private _backColor2 As Color
 
         Friend Sub New(ByVal page As XtraTabPage)
             _page = page
@@ -99,39 +91,14 @@ Namespace XtraTab
             End Set
         End Property
 
+        ''' <summary>
+        ''' The gradient's second colour; the plain tabs are painted in BackColor alone.
+        ''' </summary>
         Public Property BackColor2 As Color
-            Get
-                Return _backColor2
-            End Get
-            Set(ByVal value As Color)
-                _backColor2 = value
-                If _page.Parent IsNot Nothing Then _page.Parent.Invalidate()
-            End Set
-        End Property
     End Class
 
     Public Class TabPageChangedEventArgs
         Inherits EventArgs
-
-        Private ReadOnly _prevPage As XtraTabPage
-        Private ReadOnly _page As XtraTabPage
-
-        Public Sub New(ByVal prevPage As XtraTabPage, ByVal page As XtraTabPage)
-            _prevPage = prevPage
-            _page = page
-        End Sub
-
-        Public ReadOnly Property PrevPage As XtraTabPage
-            Get
-                Return _prevPage
-            End Get
-        End Property
-
-        Public ReadOnly Property Page As XtraTabPage
-            Get
-                Return _page
-            End Get
-        End Property
     End Class
 
 End Namespace
