@@ -5,9 +5,10 @@ Imports Xunit
 
 Public Class CALVENEX96Tests
 
-  ' PC 3000 (6 EPC words, filter 0); ProcCode 1 in bits 0-1, 5 in bits 32-35, 18 in bits 68-75,
-  ' ProcCodeCheck 1 in bits 88-91.
-  Private Const TagHex As String = "3000 400000005000000001200010"
+  ' PC 3001 (6 EPC words, filter 1): Finished.X12345678901.Finished, then MfrCode 12, plant 5,
+  ' station 3, 2012-02-29, shift 2, serial 100.
+  Private Const TagHex As String = "3001 4816FEE0E1AA0C28D83C8064"
+  Private Const TagUri As String = "urn:mellelio:tag:calvenex-96:1.2.X12345678901.2.12.5.3.2012-02-29.2.100"
 
   Private Shared Function Hex(Text As String) As CALVENEX96
     Return TryConvertTagHexToCALVENEX96(Text)
@@ -26,23 +27,25 @@ Public Class CALVENEX96Tests
 
   <Fact>
   Public Sub Job1_BuildParseAndReadFields()
-    ' The fields from MfrCode on lie past bit 95, so no tag can be built from its fields or URI.
-    Dim ex = Assert.Throws(Of EPCFieldInvalidException)(Function() New CALVENEX96(FilterValues.SingleItem,
-        ProcessCodes.Stained, "W000005", 2, 5, 3, #3/15/2010#, 2, 100))
-    Assert.Contains("MfrCode", ex.Message)
-    Dim Tag As CALVENEX96 = Nothing
-    Assert.False(TryParseTagEncodingURI("urn:mellelio:tag:calvenex-96:0.1.X12345678901.1.2.5.3.2010-03-15.2.100", Tag))
-    ' The short form is read as the full one, so it fails at the same field.
-    Assert.Contains("ItemNumber", Assert.Throws(Of EPCFieldInvalidException)(
-        Function() ParseTagEncodingURI("calvenex-96:0.1.X12345678901.1.2.5.3.2010-03-15.2.100")).Message)
+    Dim Built As New CALVENEX96(FilterValues.Grouping, ProcessCodes.Finished, "X12345678901", 12, 5, 3, #2/29/2012#, 2, 100)
+    Assert.Equal(TagHex, Built.GetTagHex())
+    Assert.Equal(TagHex, ParseTagEncodingURI(TagUri).GetTagHex())
+    Assert.Equal(TagHex, ParseTagEncodingURI(TagUri.Substring("urn:mellelio:tag:".Length)).GetTagHex())
 
-    Tag = Hex(TagHex)
-    Assert.Equal(ProcessCodes.Stained, Tag.ProcCode)
-    Assert.Equal("W00000000005", Tag.ItemNumber)
-    Assert.Equal(18UL, Tag.ItemNumericValue)
-    Assert.True(Tag.ProcessCodesMatch())
-    Assert.False(Tag.IsValid())
-    Assert.Throws(Of EPCFieldInvalidException)(Function() Tag.GetDisplayString())
+    Dim Tag As CALVENEX96 = Hex(TagHex)
+    Assert.Equal(New Object() {FilterValues.Grouping, ProcessCodes.Finished, "X12345678901", 1, 12345678901UL, ProcessCodes.Finished,
+                               CByte(12), CByte(5), CByte(3), #2/29/2012#, CByte(2), CUShort(100), &HC28D83C8064UL},
+                 New Object() {Tag.FilterValue, Tag.ProcCode, Tag.ItemNumber, Tag.ItemAlphaCodeValue, Tag.ItemNumericValue, Tag.ProcCodeCheck,
+                               Tag.MfrCode, Tag.PlantCode, Tag.StationId, Tag.ShiftDate, Tag.Shift, Tag.SerialNumber, Tag.UniqueId})
+    Assert.Equal("Finished.X12345678901.Finished.12.5.3.2012-02-29.2.100", Tag.GetDisplayString())
+    Assert.Equal("AFI: Grouping.Finished.X12345678901.Finished  GID: 12.5.3.2012-02-29.2.100", Tag.GetEncodingString())
+    Assert.Equal("05X12345678901", Tag.ItemCode)
+    Assert.True(Tag.IsValid())
+
+    ' Out-of-range fields are refused: plant 32 by the URI pattern, serial 0 by its setter.
+    Assert.False(TryParseTagEncodingURI(TagUri.Replace(".12.5.3.", ".12.32.3."), Tag))
+    Assert.Contains("SerialNumber", Assert.Throws(Of EPCFieldInvalidException)(Function() New CALVENEX96(FilterValues.Grouping,
+        ProcessCodes.Finished, "X12345678901", 12, 5, 3, #2/29/2012#, 2, 0)).Message)
   End Sub
 
   <Fact>
@@ -51,12 +54,11 @@ Public Class CALVENEX96Tests
     Assert.Equal(TagHex, Tag.GetTagHex())
     Assert.Equal(TagHex, Hex(TagHex.Replace(" ", "")).GetTagHex())
     Assert.Equal(TagHex, TryConvertTagDataToCALVENEX96(Tag.ProtocolControl, Tag.EPCData).GetTagHex())
-    Assert.Equal("urn:epc:raw:96.x400000005000000001200010", Tag.GetRawURI())
-    Assert.Equal(TagHex, TryConvertRawURItoCALVENEX96(Tag.GetRawURI()).GetTagHex())
+    Assert.Equal("urn:epc:raw:96.x4816FEE0E1AA0C28D83C8064", Tag.GetRawURI())
+    ' With the toggle bit 0 the raw URI carries no AFI, so the filter value reads 0.
+    Assert.Equal("3000" & TagHex.Substring(4), TryConvertRawURItoCALVENEX96(Tag.GetRawURI()).GetTagHex())
     ' Six words cannot hold the CRC, the PC and six EPC words of the memory map.
     Assert.Null(TryConvertTagDataToCALVENEX96(New UShort() {0, &H3000US, 0, 0, 0, 0}))
-    ' With the toggle bit 0 the raw URI carries no AFI, so the filter value does not come back.
-    Assert.Equal(FilterValues.SingleItem, TryConvertRawURItoCALVENEX96(Hex("3002" & TagHex.Substring(4)).GetRawURI()).FilterValue)
   End Sub
 
   <Fact>
@@ -80,7 +82,7 @@ Public Class CALVENEX96Tests
     Dim Tags As New List(Of CALVENEX96) From {C, B, Nothing, A}
     Tags.Sort(AddressOf Compare)
     Assert.Equal(New CALVENEX96() {Nothing, A, B, C}, Tags)
-    Assert.True(A.Equals(Hex(TagHex)))
+    Assert.True(A.Equals(Hex("3000400000005000000001200010")))
     Assert.True(A.CompareTo(B) < 0)
     Assert.True(A.CompareTo(CObj("not a tag")) > 0)
   End Sub
@@ -111,13 +113,18 @@ Public Class CALVENEX96Tests
   <Fact>
   Public Sub BitRangeChecks()
     Dim Tag As CALVENEX96 = Hex(TagHex)
-    Tag.ProcCodes = ProcessCodes.Glazed
+    Tag.ProcCodes = ProcessCodes.InsertPanel
     Tag.FilterValue = FilterValues.Pallet
-    Assert.Equal("3002 C00000005000000001200030", Tag.GetTagHex())
-    Assert.Contains("does not fit in 2 bits", Assert.Throws(Of EPCFieldInvalidException)(Sub() Tag.ProcCodes = ProcessCodes.InsertPanel).Message)
+    Assert.Equal("3002 E816FEE0E1AF0C28D83C8064", Tag.GetTagHex())
     Assert.Contains("outside 1 to 255", Assert.Throws(Of EPCFieldInvalidException)(Sub() Tag.MfrCode = 0).Message)
-    Assert.Contains("outside the 96-bit", Assert.Throws(Of EPCFieldInvalidException)(Sub() Tag.MfrCode = 2).Message)
-    Assert.Contains("outside 0 to 3", Assert.Throws(Of EPCFieldInvalidException)(Function() Hex("3000 000000000000500000000000").ItemAlphaCodeValue).Message)
+    ' A tag read with zeros where the unique fields need 1 and up, or an item number above
+    ' 999999999999, is not valid and its getters throw.
+    Tag = Hex("3000 400000005000000001200010")
+    Assert.False(Tag.IsValid())
+    Assert.Contains("MfrCode", Assert.Throws(Of EPCFieldInvalidException)(Function() Tag.GetDisplayString()).Message)
+    Tag = Hex("3001 4FFFFFFFFFFA0C28D83C8064")
+    Assert.False(Tag.IsValid())
+    Assert.Contains("out of range", Assert.Throws(Of EPCFieldInvalidException)(Function() Tag.ItemNumber).Message)
   End Sub
 
   <Theory>

@@ -100,6 +100,8 @@ Public Class StationFixture
             .PrinterIPAddress = "127.0.0.1"
             .M5eReaderUri = "tmr://" & FieldFile
             .M5e_LP_Password = ""
+            .CALVENEX96_PlantCode = 0
+            .CALVENEX96_StationId = 0
             .Write()
         End With
         Station = New Window()
@@ -149,6 +151,26 @@ Public Class LabelPrinterTests
 
     Private Sub ShowTags(ByVal ParamArray Lines() As String)
         File.WriteAllLines(station.FieldFile, Lines)
+    End Sub
+
+    ''' <summary>
+    ''' The label of run 100236: Finished.X12345678901.Finished.12.5.3.2012-02-29.2.100.
+    ''' </summary>
+    Private Const Label As String = "3001 4816FEE0E1AA0C28D83C8064"
+
+    ''' <summary>
+    ''' Runs the work with a site's plant and station codes in the settings (the defaults are 0).
+    ''' </summary>
+    Private Shared Sub WithSiteCodes(ByVal Work As Action)
+        App.Configuration.CALVENEX96_PlantCode = 5
+        App.Configuration.CALVENEX96_StationId = 3
+        Try
+            Work()
+        Finally
+            App.Configuration.CALVENEX96_PlantCode = 0
+            App.Configuration.CALVENEX96_StationId = 0
+            App.Configuration.Write()
+        End Try
     End Sub
 
 #Region "Start"
@@ -225,9 +247,17 @@ Public Class LabelPrinterTests
     End Sub
 
     <Fact>
-    Public Sub LabelTag_CannotBeMadeFromTheSettings_TheTagsFieldPositionsLieOutsideItsBits()
-        Dim tags As New TagManager(ShiftManager.FromAppConfig(App.Configuration)) With {.ItemNumber = "W123456"}
-        Assert.Throws(Of RenleTro.RFID.EPCglobal.TDS.EPCFieldInvalidException)(Function() tags.GetNextTag())
+    Public Sub LabelTag_IsMadeFromTheSettingsTheRunAndTheShift_TheDefaultPlantCodeIsRefused()
+        Dim shifts As ShiftManager = ShiftManager.FromAppConfig(App.Configuration)
+        Dim tags As New TagManager(shifts) With {.ItemNumber = "X12345678901", .ProcessCode = 2}
+        Dim refused = Assert.Throws(Of RenleTro.RFID.EPCglobal.TDS.EPCFieldInvalidException)(Function() tags.GetNextTag())
+        Assert.Contains("PlantCode", refused.Message)
+        WithSiteCodes(Sub()
+                          Dim tag As CALVENEX96 = tags.GetNextTag()
+                          Assert.Equal(String.Format("Finished.X12345678901.Finished.2.5.3.{0:yyyy-MM-dd}.{1}.{2}", shifts.ShiftStart, shifts.CurrentShift,
+                                                     App.Configuration.LastSerialNumber), tag.GetDisplayString())
+                          Assert.True(tag.IsValid())
+                      End Sub)
     End Sub
 #End Region
 
@@ -245,12 +275,18 @@ Public Class LabelPrinterTests
     End Sub
 
     <Fact>
-    Public Sub PrintRun_StopsAtTheFirstLabel_ItsTagCannotBeMade()
-        Dim other As New Window()
-        other.Enter(0, other.Form.txtPrintRunNumber, "100235")
-        Dim failure As Exception = Record.Exception(Sub() other.Ui(Sub() other.Form.btnPrintStart.PerformClick()))
-        Assert.IsType(Of RenleTro.RFID.EPCglobal.TDS.EPCFieldInvalidException)(failure.GetBaseException())
-        other.Ui(Sub() other.Form.Close())
+    Public Sub PrintRun_StopsAtTheFirstLabel_OnTheDefaultPlantCodeOrOnTheHiddenTextItReplaces()
+        Dim print As Func(Of Exception) = Function()
+                                              Dim other As New Window()
+                                              other.Enter(0, other.Form.txtPrintRunNumber, "100236")
+                                              Dim failure As Exception = Record.Exception(Sub() other.Ui(Sub() other.Form.btnPrintStart.PerformClick()))
+                                              other.Ui(Sub() other.Form.Close())
+                                              Return failure.GetBaseException()
+                                          End Function
+        Assert.Contains("PlantCode", Assert.IsType(Of RenleTro.RFID.EPCglobal.TDS.EPCFieldInvalidException)(print()).Message)
+        ' With site codes the tag is made; the text PrintLabel removes from its hex is hidden (""),
+        ' which String.Replace refuses.
+        WithSiteCodes(Sub() Assert.IsType(Of ArgumentException)(print()))
         Thread.Sleep(500)
         SyncLock station.PrinterOutput
             Assert.DoesNotContain(station.PrinterOutput, Function(line) line IsNot Nothing AndAlso line.StartsWith("Label"))
@@ -258,23 +294,27 @@ Public Class LabelPrinterTests
     End Sub
 
     <Fact>
-    Public Sub ValidationScan_CountsEachTagOnce_UnrecognisedOrOtherItemFails_SeveralTagsShowRed()
-        w.Enter(1, w.Form.txtValidateRunNumber, "100235")
-        Assert.Equal("X12345678", w.Ui(Function() w.Form.lblValidateItemDescription.Text))
+    Public Sub ValidationScan_PassesTheRunsLabel_OtherOrUnrecognisedTagsFail_EachTagCountsOnce_SeveralShowRed()
+        w.Enter(1, w.Form.txtValidateRunNumber, "100236")
+        Assert.Equal("X12345678901", w.Ui(Function() w.Form.lblValidateItemDescription.Text))
         w.Ui(Sub() w.Form.btnValidateTagsStartStop.PerformClick())
         Assert.Equal("Stop", w.Ui(Function() w.Form.btnValidateTagsStartStop.Text))
-        Dim fails As Integer = w.Ui(Function() CInt(w.Form.lblValidateFailCount.Text))
+        Dim counts As Func(Of Integer()) = Function() w.Ui(Function() {CInt(w.Form.lblValidatePassCount.Text), CInt(w.Form.lblValidateFailCount.Text)})
+        Dim before() As Integer = counts()
 
+        ShowTags(Label)
+        Window.WaitFor(Function() Run(Function(f) f.lblValidateItemDescription.Text = "Finished.X12345678901.Finished"))
+        Assert.True(Run(Function(f) f.tbpValidationScan.BackColor = Color.Green AndAlso f.lblValidateFullTagData.Text = "X12345678901"))
+        ShowTags("3000 38B7F70729290749296EFFFF")
+        Window.WaitFor(Function() Run(Function(f) f.lblValidateItemDescription.Text = "Stained.P98765432101.Stained"))
+        Assert.True(Run(Function(f) f.tbpValidationScan.BackColor = Color.Red))
+        ShowTags(Label, "3100 111111111111111111111111")
+        Window.WaitFor(Function() Run(Function(f) f.lblValidateFullTagData.Text = "2 tags in field" AndAlso f.tbpValidationScan.BackColor = Color.Red))
         ShowTags("3100 111111111111111111111111")
         Window.WaitFor(Function() Run(Function(f) f.lblValidateFullTagData.Text = "Unrecognized tag"))
-        ShowTags("3000 400000005000000001200010")
-        Window.WaitFor(Function() Run(Function(f) f.lblValidateItemDescription.Text = "Stained.W00000000005.Stained"))
-        Assert.True(Run(Function(f) f.tbpValidationScan.BackColor = Color.Red AndAlso f.lblValidateFullTagData.Text = "W00000000005"))
-        ShowTags("3000 400000005000000001200010", "3100 111111111111111111111111")
-        Window.WaitFor(Function() Run(Function(f) f.lblValidateFullTagData.Text = "2 tags in field"))
-        ShowTags("3100 111111111111111111111111")
-        Window.WaitFor(Function() Run(Function(f) f.lblValidateFullTagData.Text = "Unrecognized tag"))
-        Assert.Equal({"0", (fails + 2).ToString()}, w.Ui(Function() {w.Form.lblValidatePassCount.Text, w.Form.lblValidateFailCount.Text}))
+        ShowTags(Label)
+        Window.WaitFor(Function() Run(Function(f) f.tbpValidationScan.BackColor = Color.Green))
+        Assert.Equal({before(0) + 1, before(1) + 2}, counts())
 
         w.Ui(Sub() w.Form.btnValidateTagsStartStop.PerformClick())
         Assert.Equal("Start", w.Ui(Function() w.Form.btnValidateTagsStartStop.Text))
@@ -363,12 +403,12 @@ Public Class LabelPrinterTests
     Public Sub TagObservation_ReachesTheCoreServer_StatusShowsItsOrderNumber_QueuingWhileTheServerIsDown()
         w.Enter(0, w.Form.txtPrintRunNumber, "100240")
         Dim record As MethodInfo = GetType(frmMain).GetMethod("RecordTagObservation", BindingFlags.NonPublic Or BindingFlags.Instance)
-        Dim tag As CALVENEX96 = CALVENEX96.TryConvertTagHexToCALVENEX96("3000 400000005000000001200010")
+        Dim tag As CALVENEX96 = CALVENEX96.TryConvertTagHexToCALVENEX96(Label)
         w.Ui(Sub() record.Invoke(w.Form, {tag}))
         Window.WaitFor(Function() w.Ui(Function() w.Form.lblCoreStatus.Text.Contains("Last Observation Order #")))
         Dim stored As String = File.ReadAllText(Path.Combine(station.Folder, "observations.xml"))
         Assert.Contains("<RunNumber>100240</RunNumber>", stored)
-        Assert.Contains("<TagURI>urn:epc:raw:96.x400000005000000001200010</TagURI>", stored)
+        Assert.Contains("<TagURI>urn:epc:raw:96.x4816FEE0E1AA0C28D83C8064</TagURI>", stored)
 
         station.Core.Kill()
         Window.WaitFor(Function() Run(Function(f) f.lblCoreStatus.Text.StartsWith("queuing") AndAlso f.lblCoreStatus.ForeColor = Color.Red))

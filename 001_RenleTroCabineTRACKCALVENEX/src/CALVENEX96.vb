@@ -267,20 +267,20 @@ Public Class CALVENEX96
   End Property
   Public Property ProcCode() As ProcessCodes
     Get
-      Return CType(GetUInt64BitRange("ProcCode", 0, 2, MinProcCode, MaxProcCode), ProcessCodes)
+      Return CType(GetUInt64BitRange("ProcCode", 0, 3, MinProcCode, MaxProcCode), ProcessCodes)
     End Get
     Protected Set(value As ProcessCodes)
-      SetBitRange("ProcCode", 0, 2, MinProcCode, MaxProcCode, CByte(value))
+      SetBitRange("ProcCode", 0, 3, MinProcCode, MaxProcCode, CByte(value))
     End Set
   End Property
 
   ' SUMMARY: Item Manufacturer Reference Number
   Public Property ItemNumber() As String Implements IAWCTag.ItemNumber
     Get
-      Return GetStringBitRange("ItemNumber", 32, 4, AddressOf DecodeItemNumber)
+      Return GetStringBitRange("ItemNumber", 3, 42, AddressOf DecodeItemNumber)
     End Get
     Set(Value As String)
-      SetBitRange("ItemNumber", 32, 4, AddressOf EncodeItemNumber, Value)
+      SetBitRange("ItemNumber", 3, 42, AddressOf EncodeItemNumber, Value)
     End Set
   End Property
 
@@ -298,64 +298,64 @@ Public Class CALVENEX96
   '   "T" => 2, "P" => 3
   Public ReadOnly Property ItemAlphaCodeValue() As Integer
     Get
-      Return CInt(GetUInt64BitRange("ItemAlphaCodeValue", 48, 4, MinItemAlphaCodeValue, MaxItemAlphaCodeValue))
+      Return CInt(GetUInt64BitRange("ItemAlphaCodeValue", 3, 2, MinItemAlphaCodeValue, MaxItemAlphaCodeValue))
     End Get
   End Property
 
   ' SUMMARY: The Item Manufacturer Reference Number Numeric Value (0-999999999999)
   Public ReadOnly Property ItemNumericValue() As ULong
     Get
-      Return GetUInt64BitRange("ItemNumericValue", 68, 8, MinItemNumericValue, MaxItemNumericValue)
+      Return GetUInt64BitRange("ItemNumericValue", 5, 40, MinItemNumericValue, MaxItemNumericValue)
     End Get
   End Property
 
   ' SUMMARY: Processing Code Identifier Mirror
   Public Property ProcCodeCheck() As ProcessCodes
     Get
-      Return CType(GetUInt64BitRange("ProcCodeCheck", 88, 4, MinProcCode, MaxProcCode), ProcessCodes)
+      Return CType(GetUInt64BitRange("ProcCodeCheck", 45, 3, MinProcCode, MaxProcCode), ProcessCodes)
     End Get
     Protected Set(value As ProcessCodes)
-      SetBitRange("ProcCodeCheck", 88, 4, MinProcCode, MaxProcCode, CByte(value))
+      SetBitRange("ProcCodeCheck", 45, 3, MinProcCode, MaxProcCode, CByte(value))
     End Set
   End Property
 
   ' SUMMARY: Supplier ID (1-255)
   Public Property MfrCode() As Byte
     Get
-      Return CByte(GetUInt64BitRange("MfrCode", 120, 8, MinMfrCode, MaxMfrCode))
+      Return CByte(GetUInt64BitRange("MfrCode", 48, 8, MinMfrCode, MaxMfrCode))
     End Get
     Set(Value As Byte)
-      SetBitRange("MfrCode", 120, 8, MinMfrCode, MaxMfrCode, Value)
+      SetBitRange("MfrCode", 48, 8, MinMfrCode, MaxMfrCode, Value)
     End Set
   End Property
 
   ' SUMMARY: Plant ID (1-31)
   Public Property PlantCode() As Byte
     Get
-      Return CByte(GetUInt64BitRange("PlantCode", 152, 8, MinPlantCode, MaxPlantCode))
+      Return CByte(GetUInt64BitRange("PlantCode", 56, 5, MinPlantCode, MaxPlantCode))
     End Get
     Set(Value As Byte)
-      SetBitRange("PlantCode", 152, 8, MinPlantCode, MaxPlantCode, Value)
+      SetBitRange("PlantCode", 56, 5, MinPlantCode, MaxPlantCode, Value)
     End Set
   End Property
 
   ' SUMMARY: Station ID (1-31)
   Public Property StationId() As Byte
     Get
-      Return CByte(GetUInt64BitRange("StationId", 184, 8, MinStationId, MaxStationId))
+      Return CByte(GetUInt64BitRange("StationId", 61, 5, MinStationId, MaxStationId))
     End Get
     Set(Value As Byte)
-      SetBitRange("StationId", 184, 8, MinStationId, MaxStationId, Value)
+      SetBitRange("StationId", 61, 5, MinStationId, MaxStationId, Value)
     End Set
   End Property
 
   ' SUMMARY: Shift Date (2008-01-01 to 2031-12-31)
   Public Property ShiftDate() As DateTime
     Get
-      Return GetDateBitRange("ShiftDate", 216, 8, AddressOf DecodeShiftDate)
+      Return GetDateBitRange("ShiftDate", 66, 14, AddressOf DecodeShiftDate)
     End Get
     Set(Value As DateTime)
-      SetDateBitRange("ShiftDate", 216, 8, AddressOf EncodeShiftDate, Value)
+      SetDateBitRange("ShiftDate", 66, 14, AddressOf EncodeShiftDate, Value)
     End Set
   End Property
 
@@ -377,20 +377,20 @@ Public Class CALVENEX96
   ' SUMMARY: Shift (1-3)
   Public Property Shift() As Byte
     Get
-      Return CByte(GetUInt64BitRange("Shift", 236, 8, MinShift, MaxShift))
+      Return CByte(GetUInt64BitRange("Shift", 80, 2, MinShift, MaxShift))
     End Get
     Set(Value As Byte)
-      SetBitRange("Shift", 236, 8, MinShift, MaxShift, Value)
+      SetBitRange("Shift", 80, 2, MinShift, MaxShift, Value)
     End Set
   End Property
 
   ' SUMMARY: Serial Number (1-16383)
   Public Property SerialNumber() As UShort
     Get
-      Return CUShort(GetUInt64BitRange("SerialNumber", 268, 8, MinSerialNumber, MaxSerialNumber))
+      Return CUShort(GetUInt64BitRange("SerialNumber", 82, 14, MinSerialNumber, MaxSerialNumber))
     End Get
     Set(Value As UShort)
-      SetBitRange("SerialNumber", 268, 8, MinSerialNumber, MaxSerialNumber, Value)
+      SetBitRange("SerialNumber", 82, 14, MinSerialNumber, MaxSerialNumber, Value)
     End Set
   End Property
 #End Region
@@ -398,7 +398,7 @@ Public Class CALVENEX96
 #Region "Derived Property"
   Public ReadOnly Property UniqueId() As ULong
     Get
-      Return GetUInt64BitRange("UniqueId", 300, 0)
+      Return GetUInt64BitRange("UniqueId", 48, 48)
     End Get
   End Property
 
@@ -465,40 +465,40 @@ Public Class CALVENEX96
 
     'NOTE: The methods below assign RetVal false if a Bit Field is not within Range
 
-    RetVal = IsUInt64BitRangeValid("ProcCode", 0, 2, MinProcCode, MaxProcCode)
+    RetVal = IsUInt64BitRangeValid("ProcCode", 0, 3, MinProcCode, MaxProcCode)
 
     ' Validation runs on the raw stored bits, so a bad value is reported without going through the
     ' throwing getters.
     If RetVal Then
-      RetVal = IsItemNumberValid(GetUInt64BitRange("ItemNumber", 32, 4))
+      RetVal = IsItemNumberValid(GetUInt64BitRange("ItemNumber", 3, 42))
     End If
 
     If RetVal Then
-      RetVal = IsUInt64BitRangeValid("ProcCodeCheck", 88, 4, MinProcCode, MaxProcCode)
+      RetVal = IsUInt64BitRangeValid("ProcCodeCheck", 45, 3, MinProcCode, MaxProcCode)
     End If
 
     If RetVal Then
-      RetVal = IsUInt64BitRangeValid("MfrCode", 120, 8, MinMfrCode, MaxMfrCode)
+      RetVal = IsUInt64BitRangeValid("MfrCode", 48, 8, MinMfrCode, MaxMfrCode)
     End If
 
     If RetVal Then
-      RetVal = IsUInt64BitRangeValid("PlantCode", 152, 8, MinPlantCode, MaxPlantCode)
+      RetVal = IsUInt64BitRangeValid("PlantCode", 56, 5, MinPlantCode, MaxPlantCode)
     End If
 
     If RetVal Then
-      RetVal = IsUInt64BitRangeValid("StationId", 184, 8, MinStationId, MaxStationId)
+      RetVal = IsUInt64BitRangeValid("StationId", 61, 5, MinStationId, MaxStationId)
     End If
 
     If RetVal Then
-      RetVal = IsShiftDateValid(CUShort(GetUInt64BitRange("ShiftDate", 216, 8)))
+      RetVal = IsShiftDateValid(CUShort(GetUInt64BitRange("ShiftDate", 66, 14)))
     End If
 
     If RetVal Then
-      RetVal = IsUInt64BitRangeValid("Shift", 236, 8, MinShift, MaxShift)
+      RetVal = IsUInt64BitRangeValid("Shift", 80, 2, MinShift, MaxShift)
     End If
 
     If RetVal Then
-      RetVal = IsUInt64BitRangeValid("SerialNumber", 268, 8, MinSerialNumber, MaxSerialNumber)
+      RetVal = IsUInt64BitRangeValid("SerialNumber", 82, 14, MinSerialNumber, MaxSerialNumber)
     End If
 
     Return RetVal
