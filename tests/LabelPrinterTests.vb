@@ -85,26 +85,38 @@ Public Class StationFixture
     Public ReadOnly Printer As Process
     Public ReadOnly Station As Window
 
+    ''' <summary>
+    ''' The station's settings file as the tests found it (Nothing where there was none), put back when
+    ''' they end.
+    ''' </summary>
+    Private ReadOnly Settings As String = Path.Combine(Sentinels.DatabaseSettings.GetDataFolderPath(), "LabelPrinter.config")
+    Private ReadOnly KeptSettings() As Byte = If(File.Exists(Settings), File.ReadAllBytes(Settings), Nothing)
+
     Public Sub New()
-        Directory.CreateDirectory(Folder)
-        File.WriteAllText(FieldFile, "")
-        Core = StartCore()
-        Printer = StartStandIn("ZebraPrinterStandIn.exe", "9100")
-        AddHandler Printer.OutputDataReceived, Sub(s, e)
-                                                   SyncLock PrinterOutput
-                                                       PrinterOutput.Add(e.Data)
-                                                   End SyncLock
-                                               End Sub
-        Printer.BeginOutputReadLine()
-        With App.Configuration
-            .PrinterIPAddress = "127.0.0.1"
-            .M5eReaderUri = "tmr://" & FieldFile
-            .M5e_LP_Password = ""
-            .CALVENEX96_PlantCode = 0
-            .CALVENEX96_StationId = 0
-            .Write()
-        End With
-        Station = New Window()
+        Try
+            Directory.CreateDirectory(Folder)
+            File.WriteAllText(FieldFile, "")
+            Core = StartCore()
+            Printer = StartStandIn("ZebraPrinterStandIn.exe", "9100")
+            AddHandler Printer.OutputDataReceived, Sub(s, e)
+                                                       SyncLock PrinterOutput
+                                                           PrinterOutput.Add(e.Data)
+                                                       End SyncLock
+                                                   End Sub
+            Printer.BeginOutputReadLine()
+            With App.Configuration
+                .PrinterIPAddress = "127.0.0.1"
+                .M5eReaderUri = "tmr://" & FieldFile
+                .M5e_LP_Password = ""
+                .CALVENEX96_PlantCode = 0
+                .CALVENEX96_StationId = 0
+                .Write()
+            End With
+            Station = New Window()
+        Catch
+            PutSettingsBack()
+            Throw
+        End Try
     End Sub
 
     Public ReadOnly Property FieldFile As String
@@ -126,10 +138,18 @@ Public Class StationFixture
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        Station.Ui(Sub() Station.Form.Close())
-        For Each standIn As Process In {Core, Printer}
-            If Not standIn.HasExited Then standIn.Kill()
-        Next
+        Try
+            Station.Ui(Sub() Station.Form.Close())
+            For Each standIn As Process In {Core, Printer}
+                If Not standIn.HasExited Then standIn.Kill()
+            Next
+        Finally
+            PutSettingsBack()
+        End Try
+    End Sub
+
+    Private Sub PutSettingsBack()
+        If KeptSettings Is Nothing Then File.Delete(Settings) Else File.WriteAllBytes(Settings, KeptSettings)
     End Sub
 End Class
 
