@@ -45,6 +45,9 @@ Public Class BarcodeEngineTests
         Assert.Equal({21, 22}, IDs(engine.ConnectedScanners(1).ScannerTypes))
         engine.Close()
         Assert.Equal(0, engine.NumberOfConnectedScanners)
+        ' Closed, nothing is sent: no command or topology refresh reads as done.
+        Assert.False(engine.DeviceClaim(1))
+        Assert.False(engine.GetDeviceTopology())
     End Sub
 
     <Fact>
@@ -79,6 +82,15 @@ Public Class BarcodeEngineTests
         engine.Open()
         Assert.True(engine.ChangeScannerHostMode(1, mode, False, True))
         Assert.Contains("host mode " & code & " (silent False, permanent True)", CCoreScannerClass.Input("devices"))
+    End Sub
+
+    <Fact>
+    Public Sub HostModeCommand_SerializesWithBothFlagsInTurn()
+        Dim serializer As New Xml.Serialization.XmlSerializer(GetType(CMDDeviceSwitchHostMode))
+        Dim text As New IO.StringWriter()
+        serializer.Serialize(text, CMDDeviceSwitchHostMode.Execute(1, USBHostMode.USB_HIDKB, True, False))
+        Dim back As CMDDeviceSwitchHostMode = CType(serializer.Deserialize(New IO.StringReader(text.ToString())), CMDDeviceSwitchHostMode)
+        Assert.Equal({"XUA-45001-3", "True", "False"}, {back.HostMode, back.SilentSwitch.ToString(), back.PermChange.ToString()})
     End Sub
 
     <Fact>

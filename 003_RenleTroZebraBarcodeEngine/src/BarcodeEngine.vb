@@ -228,7 +228,8 @@ Public Class BarcodeEngine
 
         End If
 
-        Return (status = Commands.Enumerations.Response.Success)
+        ' Nothing is sent while disconnected, so the status of an earlier call must not count.
+        Return connected AndAlso (status = Commands.Enumerations.Response.Success)
 
 
     End Function
@@ -248,7 +249,8 @@ Public Class BarcodeEngine
             End Try
         End If
 
-        Return (status = Commands.Enumerations.Response.Success)
+        ' Nothing is sent while disconnected, so the status of an earlier call must not count.
+        Return connected AndAlso (status = Commands.Enumerations.Response.Success)
 
     End Function
 
@@ -348,7 +350,8 @@ Public Class BarcodeEngine
             End Try
         End If
 
-        Return (status = Commands.Enumerations.Response.Success)
+        ' Nothing is sent while disconnected, so the status of an earlier call must not count.
+        Return connected AndAlso (status = Commands.Enumerations.Response.Success)
     End Function
 
 

@@ -39,24 +39,25 @@ Public Class CMDDeviceSwitchHostMode
     ''' <summary>
     ''' Scanner target
     ''' </summary>
+    <XmlElement(Order:=1)>
     Public scannerID As Integer
 
     ''' <summary>
     ''' Xml packet identifying the desired USB enumeration type
     ''' </summary>
-    <XmlElement("arg-string")>
+    <XmlElement("arg-string", Order:=2)>
     Public HostMode As String
 
     ''' <summary>
     ''' Xml packet identifying whether or not the switch request is made quiet (will not cycle the active file descriptors)
     ''' </summary>
-    <XmlElement("arg-bool")>
+    <XmlElement("arg-bool", Order:=3)>
     Public SilentSwitch As Boolean
 
     ''' <summary>
     ''' Xml parameter representing whether or not the switch is performed as a volatile or non volatile operation (If it is permanent, upon powering off or losing connection, the device will stick with the active server configuration
     ''' </summary>
-    <XmlElement("arg-bool")>
+    <XmlElement("arg-bool", Order:=4)>
     Public PermChange As Boolean
 
     ''' <summary>
