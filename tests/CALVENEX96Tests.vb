@@ -59,6 +59,7 @@ Public Class CALVENEX96Tests
     Assert.Equal("3000" & TagHex.Substring(4), TryConvertRawURItoCALVENEX96(Tag.GetRawURI()).GetTagHex())
     ' Six words cannot hold the CRC, the PC and six EPC words of the memory map.
     Assert.Null(TryConvertTagDataToCALVENEX96(New UShort() {0, &H3000US, 0, 0, 0, 0}))
+    Assert.Equal(TagHex, TryConvertTagDataToCALVENEX96({0US, Tag.ProtocolControl}.Concat(Tag.EPCData).ToArray()).GetTagHex())
   End Sub
 
   <Fact>

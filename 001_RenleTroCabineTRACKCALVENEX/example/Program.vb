@@ -4,7 +4,7 @@ Imports RenleTro.CabineTRACK.CALVENEX
 ''' <summary>
 ''' Reads one command a line (or one from the command line) and prints what the library gives:
 '''   fields Filter ProcCode ItemNumber MfrCode PlantCode StationId yyyy-MM-dd Shift SerialNumber
-'''   uri URI | hex HEX | words PC EPCWORD… | data WORD×6 | raw RAWURI
+'''   uri URI | hex HEX | words PC EPCWORD… | data WORD×8 | raw RAWURI
 '''   item ITEMNUMBER | station N | plant N | pc HEXPC | filter N | afi N
 '''   compare HEX|nothing HEX|nothing
 ''' </summary>

@@ -192,9 +192,9 @@ Public Class CALVENEX96
       Me.StationId = StationId
 
       Dim ParsedDate As DateTime = DateTime.MinValue
-      ' Only the exact form yyyy-MM-dd is accepted. A Nothing provider means the current culture
-      ' is used.
-      If Not DateTime.TryParseExact(ShiftDateString, ShiftDateFormat, Nothing, DateTimeStyles.None, ParsedDate) Then
+      ' yyyy-MM-dd is accepted, and the one-digit month and day the URI pattern allows. A Nothing
+      ' provider means the current culture is used.
+      If Not DateTime.TryParseExact(ShiftDateString, {ShiftDateFormat, "yyyy-M-d"}, Nothing, DateTimeStyles.None, ParsedDate) Then
         Throw New EPCFieldInvalidException(EncodingScheme, "ShiftDate", ShiftDateString)
       End If
 
@@ -508,14 +508,15 @@ Public Class CALVENEX96
 #Region "Enhanced Factory Methods"
 
   ''' <summary>
-  ''' Returns Nothing instead of throwing when Data is missing or is not exactly 6 words long.
+  ''' Returns Nothing instead of throwing when Data is missing or is not the 8 words of the memory
+  ''' map (StoredCRC, PC and the six EPC words).
   ''' </summary>
   Public Shared Function TryConvertTagDataToCALVENEX96(Data() As UShort) As CALVENEX96
     If (Data Is Nothing) Then
       Return Nothing
     End If
 
-    If (Data.Length <> 6) Then
+    If (Data.Length <> MemoryMap.EpcStartIndex + MemoryMap.EpcWordCount) Then
       Return Nothing
     End If
 
@@ -906,9 +907,9 @@ Public Class CALVENEX96
     Dim FullYear As Integer = &H7D0 + YearValue
 
     Dim DayOfYear As Integer = EncodedShiftDate And &H1FF
-    ' Rejects a day number longer than its year, for example day 366 in 2009. Leap years such as
-    ' 2012 allow 366.
-    If (DayOfYear > CInt(IIf(DateTime.IsLeapYear(FullYear), 366, 365))) Then
+    ' Rejects day 0 and a day number longer than its year, for example day 366 in 2009. Leap
+    ' years such as 2012 allow 366.
+    If (DayOfYear < 1 OrElse DayOfYear > CInt(IIf(DateTime.IsLeapYear(FullYear), 366, 365))) Then
       Throw New EPCFieldInvalidException(EncodingScheme, "ShiftDate",
         EncodedShiftDate, "day of year is out of range")
     End If

@@ -27,10 +27,10 @@ Public Class CALVENEXBayTag
     Private Const SubHeaderRegexPattern As String = "(2)"
     Private Const WarehouseRegexPattern As String = "[0-9A-Z]{1}"
     Private Const AisleRegexPattern As String = "[0-9A-Z]{2}"
-    Private Const BayRegexPattern As String = "[0-9]{2}"
-    Private Const ShelfRegexPattern As String = "[0-9]{2}"
-    Private Const SlotRegexPattern As String = "[0-9]{3}"
-    Private Const AntennaConfigRegexPattern As String = "[0-9]{3}"
+    Private Const BayRegexPattern As String = "[0-9]{2,3}"
+    Private Const ShelfRegexPattern As String = "[0-9]{2,3}"
+    Private Const SlotRegexPattern As String = "[0-9]{3,4}"
+    Private Const AntennaConfigRegexPattern As String = "[0-9]{3,5}"
 
     Public Const UriRegexPatternTagBody As String _
         = HeaderRegexPattern & "\." _

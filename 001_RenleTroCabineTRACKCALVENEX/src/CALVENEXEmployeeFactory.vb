@@ -39,7 +39,7 @@ Public Class CALVENEXEmployeeFactory
             Case CALVENEX.CALVENEXConstants.EMPLOYEE_AFI
                 Return CALVENEX.CALVENEXConstants.USE_EMPLOYEE_ID_AS_TAG_ID
             Case Else
-                Return CALVENEX.CALVENEXConstants.USE_EMPLOYEE_ID_AS_TAG_ID
+                Return False
         End Select
     End Function
 

@@ -276,7 +276,7 @@ Public Class CALVENEXPlacard
             Reason = "Too Long"
             Return false
         End If
-        If Not Regex.IsMatch(ColorCode,InlineColorCodePattern) Then
+        If Not Regex.IsMatch(ColorCode,"^" & InlineColorCodePattern & "$") Then
             Reason = "Not Encodable"
             Return False
         End If
@@ -315,14 +315,16 @@ Public Class CALVENEXPlacard
         ' conversion.
         bw.Write32(CUInt(EncodedColorCode And MaxColorCodeNumericValue))
         'since color codes are encoded differently than everything else, we cannot use the standard validation routine.
-        Return Regex.IsMatch(Encoding.ASCII.GetString(bw.ToByteArray,0,bw.ToByteArray.Length).Trim().Replace(vbNullChar,""),InlineColorCodePattern)
+        Return Regex.IsMatch(Encoding.ASCII.GetString(bw.ToByteArray,0,bw.ToByteArray.Length).Trim().Replace(vbNullChar,""),"^" & InlineColorCodePattern & "$")
     End Function
     Protected Shared Function EncodeColorCode(ByVal ColorCode As String) As UInteger
+        ' Trimmed like IsValidColorCode and the decode trim, so a code the validator passes encodes.
+        ColorCode = ColorCode.Trim()
         ' Length is checked before the pattern, so the reason names the first rule that was
         ' broken.
         If ColorCode.Length < MinColorCodeRefLength Then Throw ArgumentMustBeValue(EncodingScheme,NameOf(ColorCode),ColorCode,"Too Short")
         If ColorCode.Length > MaxColorCodeRefLength Then Throw ArgumentMustBeValue(EncodingScheme,NameOf(ColorCode),ColorCode,"Too Long")
-        If Not Regex.IsMatch(ColorCode,InlineColorCodePattern) Then Throw ArgumentMustBeValue(EncodingScheme,NameOf(ColorCode),ColorCode,"Invalid Characters")
+        If Not Regex.IsMatch(ColorCode,"^" & InlineColorCodePattern & "$") Then Throw ArgumentMustBeValue(EncodingScheme,NameOf(ColorCode),ColorCode,"Invalid Characters")
         ' Pads to exactly 4 bytes so ReadU32 always has a full word; "RED" becomes "RED ", and
         ' the padding space is trimmed again on decode.
         Dim bytes As Byte() = Encoding.ASCII.GetBytes(ColorCode.PadRight(MaxColorCodeRefLength," "c))
@@ -337,7 +339,7 @@ Public Class CALVENEXPlacard
         ' up in the decoded code.
         Dim sColorCode As String = Encoding.ASCII.GetString(bw.ToByteArray,0,bw.ToByteArray.Length).Trim().Replace(vbNullChar,"")
         'since color codes are encoded differently than everything else, we cannot use the standard validation routine.
-        If Not Regex.IsMatch(sColorCode,InlineColorCodePattern) Then
+        If Not Regex.IsMatch(sColorCode,"^" & InlineColorCodePattern & "$") Then
             ' Because this throws, reading ColorCode on a tag whose stored bytes are not a
             ' valid code throws as well.
             Throw ArgumentMustBeValue(EncodingScheme,NameOf(EncodedColorCode),EncodedColorCode,"Not Decodable")
