@@ -86,11 +86,11 @@ Public Class StationFixture
     Public ReadOnly Station As Window
 
     ''' <summary>
-    ''' The station's settings file as the tests found it (Nothing where there was none), put back when
-    ''' they end.
+    ''' The station's settings and key files as the tests found them (Nothing where there was none), put
+    ''' back when they end.
     ''' </summary>
-    Private ReadOnly Settings As String = Path.Combine(Sentinels.DatabaseSettings.GetDataFolderPath(), "LabelPrinter.config")
-    Private ReadOnly KeptSettings() As Byte = If(File.Exists(Settings), File.ReadAllBytes(Settings), Nothing)
+    Private ReadOnly Settings() As String = {"LabelPrinter.config", "LabelPrinter.key"}.Select(Function(f) Path.Combine(Sentinels.DatabaseSettings.GetDataFolderPath(), f)).ToArray()
+    Private ReadOnly KeptSettings()() As Byte = Settings.Select(Function(f) If(File.Exists(f), File.ReadAllBytes(f), Nothing)).ToArray()
 
     Public Sub New()
         Try
@@ -149,7 +149,9 @@ Public Class StationFixture
     End Sub
 
     Private Sub PutSettingsBack()
-        If KeptSettings Is Nothing Then File.Delete(Settings) Else File.WriteAllBytes(Settings, KeptSettings)
+        For i As Integer = 0 To Settings.Length - 1
+            If KeptSettings(i) Is Nothing Then File.Delete(Settings(i)) Else File.WriteAllBytes(Settings(i), KeptSettings(i))
+        Next
     End Sub
 End Class
 
@@ -210,7 +212,10 @@ Public Class LabelPrinterTests
     <Fact>
     Public Sub SettingsFileIsCreatedOnFirstStart_AnUnreadableOneIsKeptAsBak()
         Dim settings As String = CType(App.Configuration.Provider, ConfigurationFileConfigurationProvider(Of AppConfig)).ConfigurationFile
+        Dim key As String = Path.Combine(Path.GetDirectoryName(settings), "LabelPrinter.key")
         Dim kept As String = File.ReadAllText(settings)
+        Dim keptKey As String = File.ReadAllText(key)
+        Dim storedUser As Func(Of String) = Function() System.Text.RegularExpressions.Regex.Match(File.ReadAllText(settings), "key=""SQLUser"" value=""([^""]+)""").Groups(1).Value
         Try
             For Each content As String In {Nothing, "<configuration><AppConfig><add key=""LastShiftNum"" value=""not a number"" /></AppConfig></configuration>"}
                 If content Is Nothing Then File.Delete(settings) Else File.WriteAllText(settings, content)
@@ -222,8 +227,20 @@ Public Class LabelPrinterTests
             Dim backups() As String = Directory.GetFiles(Path.GetDirectoryName(settings), "AppConfig_*.bak")
             Assert.Contains(backups, Function(b) File.ReadAllText(b).Contains("not a number"))
             Array.ForEach(backups, AddressOf File.Delete)
+
+            ' Another installation makes a key of its own, so the same user is stored differently; no
+            ' database password ships.
+            Dim user As String = storedUser()
+            File.Delete(key)
+            File.Delete(settings)
+            Dim other As AppDomain = AppDomain.CreateDomain("other", Nothing, AppDomain.CurrentDomain.SetupInformation)
+            other.DoCallBack(AddressOf LoadConfiguration)
+            AppDomain.Unload(other)
+            Assert.NotEqual(user, storedUser())
+            Assert.Equal("", New AppConfig().SQLPassword)
         Finally
             File.WriteAllText(settings, kept)
+            File.WriteAllText(key, keptKey)
         End Try
     End Sub
 #End Region
@@ -396,6 +413,11 @@ Public Class LabelPrinterTests
             .PrintVolts -= 1.5
             .Write()
         End With
+    End Sub
+
+    <Fact>
+    Public Sub HmacRipemd160_GivesRfc2286sValue()
+        Assert.Equal("3abAITpIWp4k9HQgZKfwM7Q8QGk=", Security.EncryptStringHMACRIPEMD160("what do ya want for nothing?", "Jefe"))
     End Sub
 
     <Fact>

@@ -184,7 +184,8 @@ Public Class AppConfig
 	Private Const DefaultSQLUser As String = "bvrfid"
 
 	Public Property SQLPassword As String
-	Private Const DefaultSQLPassword As String = "<SQL_PASSWORD>"
+	' No password ships: the site sets its own in the settings file, where it is stored encrypted.
+	Private Const DefaultSQLPassword As String = ""
 
 	Public Property SQLTableName As String
 	Private Const DefaultSQLTableName As String = "RFIDP1L1"
@@ -271,9 +272,25 @@ Public Class AppConfig
 			' Properties named here are written encrypted with EncryptionKey. Renaming one of them
 			' means changing this string as well, or that value is saved as plain text.
 			.PropertiesToEncrypt = "RG900_SerialNumber,RG900_BvsSQLSerialNumber,SQLUser,SQLPassword"
-			.EncryptionKey = "<ENCRYPTION_KEY>"
+			.EncryptionKey = GetEncryptionKey()
 		End With
 		Return retval
+	End Function
+
+	''' <summary>
+	''' The key is this installation's own, made at random on the first start and kept in
+	''' LabelPrinter.key beside the settings file, so nothing the program ships can decrypt them.
+	''' </summary>
+	Private Shared Function GetEncryptionKey() As String
+		Dim keyFile As String = IO.Path.Combine(DatabaseSettings.GetDataFolderPath(), "LabelPrinter.key")
+		If Not IO.File.Exists(keyFile) Then
+			Dim key(31) As Byte
+			Using random As New System.Security.Cryptography.RNGCryptoServiceProvider()
+				random.GetBytes(key)
+			End Using
+			IO.File.WriteAllText(keyFile, Convert.ToBase64String(key))
+		End If
+		Return IO.File.ReadAllText(keyFile).Trim()
 	End Function
 
 End Class

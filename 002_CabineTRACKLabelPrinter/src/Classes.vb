@@ -73,7 +73,7 @@ Module Security
     Public Function EncryptStringHMACRIPEMD160(ByVal PlainTextString As String, ByVal Salt As String) As String
         Dim Encoder As System.Text.ASCIIEncoding = New System.Text.ASCIIEncoding()
         Dim ByteSource As Byte() = Encoder.GetBytes(PlainTextString)
-        Dim CryptoPro As System.Security.Cryptography.HMACSHA1 = New System.Security.Cryptography.HMACSHA1(Encoder.GetBytes(Salt))
+        Dim CryptoPro As System.Security.Cryptography.HMACRIPEMD160 = New System.Security.Cryptography.HMACRIPEMD160(Encoder.GetBytes(Salt))
         Dim ByteHash As Byte() = CryptoPro.ComputeHash(ByteSource)
 
         Return Convert.ToBase64String(ByteHash)

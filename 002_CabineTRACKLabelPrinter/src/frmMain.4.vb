@@ -29,7 +29,7 @@ Partial Public Class frmMain
     Private Sub ShowPrintMenu(sender As Object, e As EventArgs) Handles btnMenu.Click
         ' The point is the button's bottom-left corner, turned into screen coordinates so the menu
         ' drops below the button.
-        cmsMenu.Show(btnMenu.PointToScreen(New Point(0, btnMenu.Height)), ToolStripDropDownDirection.BelowLeft)
+        cmsMenu.Show(btnMenu.PointToScreen(New Point(0, btnMenu.Height)), ToolStripDropDownDirection.BelowRight)
     End Sub
 
     Private Sub OnMenuItemClick(sender As Object, e As EventArgs)
