@@ -29,6 +29,10 @@ Public Class CALVENEXPlacard
     Private Const InlineLegacyHeaderPattern = "(1)"
     Private Const InlineLegacySubHeaderPattern = "(0)"
     Private Const InlineColorCodePattern = "[0-9A-Z]{1,4}"
+    ''' <summary>
+    ''' The whole code, not just a part of it, must match.
+    ''' </summary>
+    Private Const ColorCodePattern = "^" & InlineColorCodePattern & "$"
     Public Const UriRegexPatternTagBody As String = InlineLegacyHeaderPattern & "\." & _
                                                     InlineLegacySubHeaderPattern & "\." & _
                                                     InlineColorCodePattern
@@ -276,7 +280,7 @@ Public Class CALVENEXPlacard
             Reason = "Too Long"
             Return false
         End If
-        If Not Regex.IsMatch(ColorCode,"^" & InlineColorCodePattern & "$") Then
+        If Not Regex.IsMatch(ColorCode,ColorCodePattern) Then
             Reason = "Not Encodable"
             Return False
         End If
@@ -315,7 +319,7 @@ Public Class CALVENEXPlacard
         ' conversion.
         bw.Write32(CUInt(EncodedColorCode And MaxColorCodeNumericValue))
         'since color codes are encoded differently than everything else, we cannot use the standard validation routine.
-        Return Regex.IsMatch(Encoding.ASCII.GetString(bw.ToByteArray,0,bw.ToByteArray.Length).Trim().Replace(vbNullChar,""),"^" & InlineColorCodePattern & "$")
+        Return Regex.IsMatch(Encoding.ASCII.GetString(bw.ToByteArray,0,bw.ToByteArray.Length).Trim().Replace(vbNullChar,""),ColorCodePattern)
     End Function
     Protected Shared Function EncodeColorCode(ByVal ColorCode As String) As UInteger
         ' Trimmed like IsValidColorCode and the decode trim, so a code the validator passes encodes.
@@ -324,7 +328,7 @@ Public Class CALVENEXPlacard
         ' broken.
         If ColorCode.Length < MinColorCodeRefLength Then Throw ArgumentMustBeValue(EncodingScheme,NameOf(ColorCode),ColorCode,"Too Short")
         If ColorCode.Length > MaxColorCodeRefLength Then Throw ArgumentMustBeValue(EncodingScheme,NameOf(ColorCode),ColorCode,"Too Long")
-        If Not Regex.IsMatch(ColorCode,"^" & InlineColorCodePattern & "$") Then Throw ArgumentMustBeValue(EncodingScheme,NameOf(ColorCode),ColorCode,"Invalid Characters")
+        If Not Regex.IsMatch(ColorCode,ColorCodePattern) Then Throw ArgumentMustBeValue(EncodingScheme,NameOf(ColorCode),ColorCode,"Invalid Characters")
         ' Pads to exactly 4 bytes so ReadU32 always has a full word; "RED" becomes "RED ", and
         ' the padding space is trimmed again on decode.
         Dim bytes As Byte() = Encoding.ASCII.GetBytes(ColorCode.PadRight(MaxColorCodeRefLength," "c))
@@ -339,7 +343,7 @@ Public Class CALVENEXPlacard
         ' up in the decoded code.
         Dim sColorCode As String = Encoding.ASCII.GetString(bw.ToByteArray,0,bw.ToByteArray.Length).Trim().Replace(vbNullChar,"")
         'since color codes are encoded differently than everything else, we cannot use the standard validation routine.
-        If Not Regex.IsMatch(sColorCode,"^" & InlineColorCodePattern & "$") Then
+        If Not Regex.IsMatch(sColorCode,ColorCodePattern) Then
             ' Because this throws, reading ColorCode on a tag whose stored bytes are not a
             ' valid code throws as well.
             Throw ArgumentMustBeValue(EncodingScheme,NameOf(EncodedColorCode),EncodedColorCode,"Not Decodable")
