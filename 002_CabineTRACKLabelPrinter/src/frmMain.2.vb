@@ -27,18 +27,18 @@ Partial Public Class frmMain
     ''' from it, before the first label is printed at the end of loading.
     ''' </summary>
     Private Sub OnFormLoad(sender As Object, e As EventArgs) Handles btnPrintStart.Click
-        _currentRun = SingletonHolder1393.InvokeStatic(_currentRecord, GorseHolder.InvokeStatic(SingletonHolder1112.Invoke(SingletonHolder134.Invoke(Me))))
+        _currentRun = New PrintRun(_currentRecord, Integer.Parse(txtPrintQty.Text))
         DisablePrintControls()
-        ServiceHolder31.Invoke(_tagManager, SingletonHolder097.Invoke(_currentRun))
+        _tagManager.ItemNumber = _currentRun.ItemNumber
         ' CByte throws an OverflowException if ProcessCode is outside 0 to 255. It also needs
         ' _currentRecord to be set, as does the line above.
-        ProcessCodeHolder.Invoke(_tagManager, CByte(_currentRecord.ProcessCode))
-        SingletonHolder90.Invoke(ServiceHolder11.Invoke(Me), EmbeddedData.ReadInt32(2736) <> 0)
-        SingletonHolder1422.Invoke(Holder088.Invoke(Me), StringResources.GetString(2656))
-        SingletonHolder90.Invoke(ServiceHolder37.Invoke(Me), EmbeddedData.ReadInt32(2740) <> 0)
-        PrismHolder.Invoke(SingletonHolder0052.Invoke(Me), EmbeddedData.ReadInt32(2744))
-        ServiceHolder32.Invoke(Sentinel114.Invoke(SingletonHolder0052.Invoke(Me)), _currentRun.PrintQuantity)
-        HavenHolder.Invoke(SentinelGadget.Invoke(Me), SingletonHolder039.InvokeStatic(StringResources.GetString(3845), _currentRun.PrintQuantity))
+        _tagManager.ProcessCode = CByte(_currentRecord.ProcessCode)
+        btnPrintStart.Enabled = EmbeddedData.ReadInt32(2736) <> 0
+        btnPrintPause.Text = StringResources.GetString(2656)
+        Panel2.Enabled = EmbeddedData.ReadInt32(2740) <> 0
+        ProgressBarControl1.Position = EmbeddedData.ReadInt32(2744)
+        ProgressBarControl1.Properties.Maximum = _currentRun.PrintQuantity
+        lblPrintingLabels.Text = String.Format(StringResources.GetString(3845), _currentRun.PrintQuantity)
         _printingLevel = CType(EmbeddedData.ReadInt32(2748), PrintingLevel)
         PrintLabel()
         UpdateControlButtons()
@@ -52,11 +52,11 @@ Partial Public Class frmMain
             If CInt(level) = EmbeddedData.ReadInt32(2756) Then
                 _printingLevel = CType(EmbeddedData.ReadInt32(2760), PrintingLevel)
                 PrintLabel()
-                SingletonHolder1422.Invoke(Holder088.Invoke(Me), StringResources.GetString(2656))
+                btnPrintPause.Text = StringResources.GetString(2656)
             End If
         Else
             _printingLevel = CType(EmbeddedData.ReadInt32(2764), PrintingLevel)
-            SingletonHolder1422.Invoke(Holder088.Invoke(Me), StringResources.GetString(2963))
+            btnPrintPause.Text = StringResources.GetString(2963)
         End If
     End Sub
 
@@ -67,14 +67,14 @@ Partial Public Class frmMain
     Private Sub SetPrintMode(enable As Boolean)
         ' The printing level is reset whichever way the mode is switched.
         _printingLevel = CType(EmbeddedData.ReadInt32(2772), PrintingLevel)
-        SingletonHolder90.Invoke(ServiceHolder37.Invoke(Me), EmbeddedData.ReadInt32(2776) <> 0)
+        Panel2.Enabled = EmbeddedData.ReadInt32(2776) <> 0
         If enable Then
-            ClearValueHolder.Invoke(SingletonHolder1022.Invoke(Me), Nothing)
-            ClearValueHolder.Invoke(SingletonHolder134.Invoke(Me), Nothing)
+            txtPrintRunNumber.Text = Nothing
+            txtPrintQty.Text = Nothing
         Else
-            SingletonHolder90.Invoke(ServiceHolder11.Invoke(Me), SentinelJacket.Invoke(_runNumberValidator))
+            btnPrintStart.Enabled = _runNumberValidator.IsValid
         End If
-        Dim state As Boolean = SingletonHolder79.Invoke(SingletonHolder1022.Invoke(Me))
+        txtPrintRunNumber.Focus()
     End Sub
 
     Private Sub UpdateStatusLabels()
@@ -82,7 +82,7 @@ Partial Public Class frmMain
         ' availability replaces it.
         Dim printerAvailable As Boolean = (EmbeddedData.ReadInt32(2780) And &HFF) <> 0
         If _printer IsNot Nothing Then
-            printerAvailable = AvailabilityHolder.Invoke(_printer)
+            printerAvailable = _printer.IsConnected
         End If
         Dim statusFormat As String = StringResources.GetString(3894)
         Dim mode As String
@@ -91,50 +91,50 @@ Partial Public Class frmMain
         Else
             mode = StringResources.GetString(3936)
         End If
-        Dim statusText As String = SingletonHolder039.InvokeStatic(statusFormat, mode)
-        HavenHolder.Invoke(Holder083.Invoke(Me), statusText)
-        LedgeHolder.Invoke(Holder083.Invoke(Me), If(printerAvailable, SingletonHolder41.InvokeStatic(), Holder057.InvokeStatic()))
-        SentinelCricket.Invoke(Holder083.Invoke(Me), If(printerAvailable, ServiceHolder84.InvokeStatic(), SentinelUmbrella.InvokeStatic()))
+        Dim statusText As String = String.Format(statusFormat, mode)
+        lblPrinterStatus.Text = statusText
+        lblPrinterStatus.ForeColor = If(printerAvailable, Color.White, Color.Black)
+        lblPrinterStatus.BackColor = If(printerAvailable, Color.Green, Color.Red)
     End Sub
 
     Private Sub ProcessRfidRead(success As Boolean, tagData As String)
         ' Both the reported success flag and the check on the tag data must pass. Anything else
         ' goes to the final branch, which stops printing and shows an error.
-        If success And (If(SingletonHolder033.InvokeStatic(tagData), 1, 0) = EmbeddedData.ReadInt32(2784)) Then
-            Dim logRecord As RFIDPrintLogRecord = SentinelLemur.InvokeStatic(tagData)
+        If success And (If(String.IsNullOrEmpty(tagData), 1, 0) = EmbeddedData.ReadInt32(2784)) Then
+            Dim logRecord As RFIDPrintLogRecord = RFIDPrintLogRecord.Parse(tagData)
             Dim level As Integer = EmbeddedData.ReadInt32(2788)
             Dim message As String = StringResources.GetString(3951)
             Dim args As Object() = New Object(EmbeddedData.ReadInt32(2792) - 1) {}
-            args(EmbeddedData.ReadInt32(2796)) = Holder118.Invoke(logRecord)
-            SentinelNoodle.InvokeStatic(CType(level, RenleTro.Logger.LogLevel), message, args)
+            args(EmbeddedData.ReadInt32(2796)) = logRecord.ToString()
+            RenleTro.Logger.Log(CType(level, RenleTro.Logger.LogLevel), message, args)
             ' A Nothing log record also falls to the failure branch. Only a record whose RFID
             ' status passes the comparison counts as a good label.
-            If logRecord IsNot Nothing AndAlso Sentinel059.InvokeStatic(logRecord.RFIDStatus, StringResources.GetString(3996), EmbeddedData.ReadInt32(2800) <> 0) = EmbeddedData.ReadInt32(2804) Then
+            If logRecord IsNot Nothing AndAlso String.Compare(logRecord.RFIDStatus, StringResources.GetString(3996), EmbeddedData.ReadInt32(2800) <> 0) = EmbeddedData.ReadInt32(2804) Then
                 ' The count is raised before the completion check below, so the label that
                 ' finishes the run is included in the total.
                 _currentRun.PrintedQty += EmbeddedData.ReadInt32(2808)
                 Dim tag As CALVENEX96
-                PrismHolder.Invoke(SingletonHolder0052.Invoke(Me), _currentRun.PrintedQty)
-                LedgeHolder.Invoke(StatusControlHolder.Invoke(Me), SingletonHolder41.InvokeStatic())
+                ProgressBarControl1.Position = _currentRun.PrintedQty
+                lblPrintStatus.ForeColor = Color.White
                 ' The tag is parsed after the label has already been counted. If parsing returns
                 ' Nothing, the label stays counted but no observation is sent to the tracking
                 ' server.
-                tag = Holder103.InvokeStatic(ValeHolder.Invoke(logRecord.Data, EmbeddedData.ReadInt32(2812), StringResources.GetString(4013)))
+                tag = CALVENEX96.TryConvertTagHexToCALVENEX96(logRecord.Data.Insert(EmbeddedData.ReadInt32(2812), StringResources.GetString(4013)))
                 If tag IsNot Nothing Then
                     RecordTagObservation(tag)
                 End If
                 ' Returning here means PrintLabel is not called again once the run is complete.
-                If Holder073.Invoke(_currentRun) Then
+                If _currentRun.IsDone() Then
                     _printingLevel = CType(EmbeddedData.ReadInt32(2816), PrintingLevel)
-                    LedgeHolder.Invoke(StatusControlHolder.Invoke(Me), SingletonHolder41.InvokeStatic())
+                    lblPrintStatus.ForeColor = Color.White
                     ShowMessage(StringResources.GetString(4016), CType(EmbeddedData.ReadInt32(2820), MessageBoxButtons), CType(EmbeddedData.ReadInt32(2824), MessageBoxIcon), CType(EmbeddedData.ReadInt32(2828), MessageBoxDefaultButton), CType(EmbeddedData.ReadInt32(2832), MessageBoxOptions))
-                    SingletonHolder90.Invoke(Holder088.Invoke(Me), EmbeddedData.ReadInt32(2836) <> 0)
-                    SingletonHolder90.Invoke(SingletonHolder1202.Invoke(Me), EmbeddedData.ReadInt32(2840) <> 0)
+                    btnPrintPause.Enabled = EmbeddedData.ReadInt32(2836) <> 0
+                    btnPrintCancel.Enabled = EmbeddedData.ReadInt32(2840) <> 0
                     Return
                 End If
                 ' The progress text shows PrintedQty adjusted by a stored offset, out of
                 ' PrintQuantity.
-                HavenHolder.Invoke(SentinelGadget.Invoke(Me), SingletonHolder1373.InvokeStatic(StringResources.GetString(4053), _currentRun.PrintedQty + EmbeddedData.ReadInt32(2844), _currentRun.PrintQuantity))
+                lblPrintingLabels.Text = String.Format(StringResources.GetString(4053), _currentRun.PrintedQty + EmbeddedData.ReadInt32(2844), _currentRun.PrintQuantity)
                 ' The next label is printed automatically only at this printing level. At other
                 ' levels the screen waits for the operator.
                 If CInt(_printingLevel) = EmbeddedData.ReadInt32(2848) Then
@@ -142,33 +142,33 @@ Partial Public Class frmMain
                 End If
             Else
                 _printingLevel = CType(EmbeddedData.ReadInt32(2852), PrintingLevel)
-                LedgeHolder.Invoke(StatusControlHolder.Invoke(Me), SentinelUmbrella.InvokeStatic())
+                lblPrintStatus.ForeColor = Color.Red
                 ShowMessage(StringResources.GetString(4106), CType(EmbeddedData.ReadInt32(2856), MessageBoxButtons), CType(EmbeddedData.ReadInt32(2860), MessageBoxIcon), CType(EmbeddedData.ReadInt32(2864), MessageBoxDefaultButton), CType(EmbeddedData.ReadInt32(2868), MessageBoxOptions))
             End If
         Else
             _printingLevel = CType(EmbeddedData.ReadInt32(2872), PrintingLevel)
-            LedgeHolder.Invoke(StatusControlHolder.Invoke(Me), SentinelUmbrella.InvokeStatic())
+            lblPrintStatus.ForeColor = Color.Red
             ShowMessage(StringResources.GetString(4238), CType(EmbeddedData.ReadInt32(2876), MessageBoxButtons), CType(EmbeddedData.ReadInt32(2880), MessageBoxIcon), CType(EmbeddedData.ReadInt32(2884), MessageBoxDefaultButton), CType(EmbeddedData.ReadInt32(2888), MessageBoxOptions))
-            SingletonHolder90.Invoke(Holder088.Invoke(Me), EmbeddedData.ReadInt32(2892) <> 0)
-            SingletonHolder90.Invoke(SingletonHolder1202.Invoke(Me), EmbeddedData.ReadInt32(2896) <> 0)
+            btnPrintPause.Enabled = EmbeddedData.ReadInt32(2892) <> 0
+            btnPrintCancel.Enabled = EmbeddedData.ReadInt32(2896) <> 0
         End If
     End Sub
 
     Private Sub PrintLabel()
-        Dim tagList As String = Sentinel120.Invoke(SingletonHolder94.Invoke(_tagManager))
+        Dim tagList As String = _tagManager.GetNextTag().GetTagHex()
         ' This extra replacement depends on the configuration. The removal below always runs.
-        If SingletonHolder67.Invoke(App.Configuration) Then
-            tagList = SentinelWalrus.Invoke(tagList, StringResources.GetString(4301), StringResources.GetString(4312))
+        If App.Configuration.LabelTagUMIBitSet Then
+            tagList = tagList.Replace(StringResources.GetString(4301), StringResources.GetString(4312))
         End If
         ' The resource string removed here is the same one passed when reading tag data back in
         ' ProcessRfidRead.
-        tagList = SentinelWalrus.Invoke(tagList, StringResources.GetString(4013), "")
-        Dim labelData As String = SlateHolder.InvokeStatic(tagList, ServiceHolder137.Invoke(_currentRun), ServiceHolder106.Invoke(_currentRun), Sentinel008.Invoke(_currentRun))
+        tagList = tagList.Replace(StringResources.GetString(4013), "")
+        Dim labelData As String = ZebraConfig.BuildLabel(tagList, _currentRun.RunNumber, _currentRun.OrderNumber, _currentRun.Dimension)
         ' The tag list and the finished label data are logged before they go to the printer, so a
         ' failed print can be matched to what was sent.
-        SentinelNoodle.InvokeStatic(CType(EmbeddedData.ReadInt32(2900), RenleTro.Logger.LogLevel), SingletonHolder0202.InvokeStatic(StringResources.GetString(4323), tagList), New Object(EmbeddedData.ReadInt32(2904) - 1) {})
-        SentinelNoodle.InvokeStatic(CType(EmbeddedData.ReadInt32(2908), RenleTro.Logger.LogLevel), SingletonHolder0202.InvokeStatic(StringResources.GetString(4350), labelData), New Object(EmbeddedData.ReadInt32(2912) - 1) {})
-        Holder142.Invoke(_printer, labelData)
+        RenleTro.Logger.Log(CType(EmbeddedData.ReadInt32(2900), RenleTro.Logger.LogLevel), String.Concat(StringResources.GetString(4323), tagList), New Object(EmbeddedData.ReadInt32(2904) - 1) {})
+        RenleTro.Logger.Log(CType(EmbeddedData.ReadInt32(2908), RenleTro.Logger.LogLevel), String.Concat(StringResources.GetString(4350), labelData), New Object(EmbeddedData.ReadInt32(2912) - 1) {})
+        _printer.Print(labelData)
     End Sub
 
     ''' <summary>
@@ -176,16 +176,16 @@ Partial Public Class frmMain
     ''' EPCEncoding.
     ''' </summary>
     Private Sub RecordTagObservation(tag As IAWCTag)
-        Dim observation As TagObservation = VelvetHolder.InvokeStatic()
-        observation.Timestamp = ServiceHolder46.InvokeStatic()
+        Dim observation As New TagObservation()
+        observation.Timestamp = DateTime.Now
         observation.Warehouse = _currentRecord.WareHouse
         observation.RunNumber = _currentRecord.RunNumber
-        observation.StationName = SingletonHolder103.Invoke(App.Configuration)
+        observation.StationName = App.Configuration.StationName
         observation.ObsType = CType(EmbeddedData.ReadInt32(2916), TagObservation.ObservationType)
         observation.ReaderId = EmbeddedData.ReadInt32(2920)
         observation.Antenna = EmbeddedData.ReadInt32(2924)
-        Holder089.Invoke(observation, CType(tag, EPCEncoding))
-        Dim written As Boolean = PineHolder.Invoke(_coreClient, observation)
+        observation.SetTag(CType(tag, EPCEncoding))
+        _coreClient.WriteObservation(observation)
     End Sub
 
     ''' <summary>
@@ -198,13 +198,13 @@ Partial Public Class frmMain
         _messageIcon = messageIcon
         _messageDefaultButton = defaultButton
         _messageOptions = options
-        Holder066.InvokeStatic(Me)
-        SentinelRowan.Invoke(MessagePanelHolder.Invoke(Me))
-        SingletonHolder132.Invoke(MessagePanelHolder.Invoke(Me), EmbeddedData.ReadInt32(2928) <> 0)
+        LoadPanel()
+        pnlPrintStatusNotification.BringToFront()
+        pnlPrintStatusNotification.Visible = EmbeddedData.ReadInt32(2928) <> 0
     End Sub
 
     Private Sub DisablePrintControls()
-        SingletonHolder132.Invoke(MessagePanelHolder.Invoke(Me), EmbeddedData.ReadInt32(2932) <> 0)
+        pnlPrintStatusNotification.Visible = EmbeddedData.ReadInt32(2932) <> 0
     End Sub
 
     ''' <summary>
@@ -212,9 +212,9 @@ Partial Public Class frmMain
     ''' the fields' default values.
     ''' </summary>
     Protected Sub LoadPanel()
-        Holder032.Invoke(ServiceHolder91.Invoke(Me), MapMessageIconToResult(_messageIcon))
-        HavenHolder.Invoke(StatusControlHolder.Invoke(Me), _messageText)
-        SingletonHolder43.Invoke(StatusControlHolder.Invoke(Me), GetMessageAlignment(_messageOptions))
+        lblIcon.Image = MapMessageIconToResult(_messageIcon)
+        lblPrintStatus.Text = _messageText
+        lblPrintStatus.TextAlign = GetMessageAlignment(_messageOptions)
         ShowMessageButtons(_messageButtons, _messageDefaultButton)
     End Sub
 
