@@ -26,7 +26,7 @@ Partial Public Class frmMain
     ''' The order matters: the run is built from _currentRecord, then the tag manager is configured
     ''' from it, before the first label is printed at the end of loading.
     ''' </summary>
-    Private Sub OnFormLoad(sender As Object, e As EventArgs) Handles btnPrintStart.Click
+    Private Sub OnPrintStartClick(sender As Object, e As EventArgs) Handles btnPrintStart.Click
         _currentRun = New PrintRun(_currentRecord, Integer.Parse(txtPrintQty.Text))
         DisablePrintControls()
         _tagManager.ItemNumber = _currentRun.ItemNumber
@@ -77,7 +77,7 @@ Partial Public Class frmMain
         txtPrintRunNumber.Focus()
     End Sub
 
-    Private Sub UpdateStatusLabels()
+    Private Sub UpdatePrinterStatusLabel()
         ' This default applies only when there is no printer object. Otherwise the printer's own
         ' availability replaces it.
         Dim printerAvailable As Boolean = (EmbeddedData.ReadInt32(2780) And &HFF) <> 0

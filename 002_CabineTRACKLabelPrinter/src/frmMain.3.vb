@@ -15,9 +15,9 @@ Imports RenleTro.RFID.ThingMagic.C1G2
 Partial Public Class frmMain
     Inherits System.Windows.Forms.Form
 
-    Private _currentText As String
-    Private _printedCount As Integer
-    Private _batchCount As Integer
+    Private _expectedItemNumber As String
+    Private _passCount As Integer
+    Private _failCount As Integer
 
 #Region "M5e"
 
@@ -31,7 +31,7 @@ Partial Public Class frmMain
                 Me.BeginInvoke(New M5eControl.ConnectionStatusChangedDelegate(AddressOf OnReaderConnectionChanged), e)
             Else
 
-                Me.UpdateStatusLabel()
+                Me.UpdateReaderStatusLabel()
                 Me.ResetReader()
                 Me.UpdateControlButtons()
             End If
@@ -212,25 +212,24 @@ Partial Public Class frmMain
                 lblValidateFullTagData.Text = "Unrecognized tag"
                 resultColor = Color.Red
                 ' A tag whose data is not an IAWCTag counts as a fail, once per EPC.
-                _batchCount += increment
+                _failCount += increment
             Else
                 lblValidateItemDescription.Text = calvenexTag.ItemDescription
                 lblValidateFullTagData.Text = calvenexTag.ItemNumber
                 ' A pass needs an exact, case-sensitive match between the tag's item number and
                 ' the item being printed.
-                If calvenexTag.ItemNumber = _currentText Then
-                    _printedCount += increment
+                If calvenexTag.ItemNumber = _expectedItemNumber Then
+                    _passCount += increment
                     resultColor = Color.Green
                 Else
-                    _batchCount += increment
+                    _failCount += increment
                     resultColor = Color.Red
                 End If
             End If
         End If
 
-        ' The fail count is shown from _batchCount.
-        lblValidatePassCount.Text = _printedCount.ToString()
-        lblValidateFailCount.Text = _batchCount.ToString()
+        lblValidatePassCount.Text = _passCount.ToString()
+        lblValidateFailCount.Text = _failCount.ToString()
         tbpValidationScan.BackColor = resultColor
     End Sub
 

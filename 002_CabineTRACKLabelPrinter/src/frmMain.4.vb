@@ -11,7 +11,7 @@ Imports RenleTro.CabineTRACK.CWS.Comm
 Partial Public Class frmMain
     Inherits Form
 
-    Private Sub UpdateStatusLabel()
+    Private Sub UpdateReaderStatusLabel()
         Dim Connected As Boolean = False
         ' Without a reader control, the configured default password is shown and the status stays
         ' red.
@@ -36,7 +36,7 @@ Partial Public Class frmMain
         SetupDBTables(Me)
     End Sub
 
-    Private Sub OnFormLoad2(sender As Object, e As EventArgs) Handles mnuOptions.Click
+    Private Sub OnOptionsClick(sender As Object, e As EventArgs) Handles mnuOptions.Click
         Dim IsCancelled As Boolean = False
         ' A wrong password does not stop the options dialog; it opens with master configuration
         ' disabled.
@@ -47,28 +47,27 @@ Partial Public Class frmMain
 
         Using frmOptionsInst As New frmOptions(ConfigureMasterEnabled = True)
             ' Snapshot the settings before the dialog so changes can be detected once it closes.
-            Dim VolPrintDir As Double = App.Configuration.PrintVolts
-            Dim PrinterName As String = App.Configuration.PrinterIPAddress
+            Dim PrintVolts As Double = App.Configuration.PrintVolts
+            Dim PrinterAddress As String = App.Configuration.PrinterIPAddress
             Dim PrinterCol As Byte = App.Configuration.PrinterColorMode
             Dim Colors As Byte = App.Configuration.PrinterColors
             Dim ColorResid As Byte = App.Configuration.PrinterColorOnResidue
-            Dim AITooFast As Boolean = App.Configuration.AITooFast
-            Dim AITIntFast As TimeSpan = App.Configuration.Shift1StartTime
-            Dim AITIntMed As TimeSpan = App.Configuration.Shift2StartTime
-            Dim AITIntSlow As TimeSpan = App.Configuration.Shift3StartTime
+            Dim Shift1Start As TimeSpan = App.Configuration.Shift1StartTime
+            Dim Shift2Start As TimeSpan = App.Configuration.Shift2StartTime
+            Dim Shift3Start As TimeSpan = App.Configuration.Shift3StartTime
 
-            Dim Result = frmOptionsInst.ShowDialog()
+            frmOptionsInst.ShowDialog()
 
             ' The printer is reinitialised and reconnected only when its name changed.
-            If App.Configuration.PrinterIPAddress <> PrinterName Then
-                Dim Disconnected As Boolean = _printer.Disconnect(0)
+            If App.Configuration.PrinterIPAddress <> PrinterAddress Then
+                _printer.Disconnect(0)
                 _printer.InitializePrinter(App.Configuration.PrinterIPAddress)
                 _printer.Connect()
             End If
 
             ' A changed interval rebuilds the shift schedule. The TagManager is built after the
             ' new ShiftManager, so it uses the new schedule.
-            If App.Configuration.Shift1StartTime <> AITIntFast OrElse App.Configuration.Shift2StartTime <> AITIntMed OrElse App.Configuration.Shift3StartTime <> AITIntSlow Then
+            If App.Configuration.Shift1StartTime <> Shift1Start OrElse App.Configuration.Shift2StartTime <> Shift2Start OrElse App.Configuration.Shift3StartTime <> Shift3Start Then
                 _shiftManager = New ShiftManager(App.Configuration.Shift1StartTime, App.Configuration.Shift2StartTime, App.Configuration.Shift3StartTime)
                 AddHandler _shiftManager.OnShiftChange, AddressOf OnShiftChanged
                 ShowShiftInfo()
@@ -101,7 +100,7 @@ Partial Public Class frmMain
 
             ' The voltage is sent to the reader only when it differs from the value before the
             ' dialog.
-            If VolPrintDir <> App.Configuration.PrintVolts Then
+            If PrintVolts <> App.Configuration.PrintVolts Then
                 _readerControl.PrinterVoltage = App.Configuration.PrintVolts
             End If
         End Using

@@ -83,7 +83,7 @@ Partial Public Class frmMain
     ''' malformed or unknown clears it.
     ''' </summary>
     Protected Function ValidateValidationRunNumber(ByVal Ctrl As Control) As Boolean
-        _currentText = Nothing
+        _expectedItemNumber = Nothing
         lblValidateItemDescription.Text = Nothing
 
         Dim record As CWSRFIDRecord = Nothing
@@ -92,7 +92,7 @@ Partial Public Class frmMain
             Return False
         End If
 
-        _currentText = record.ItemNumber
+        _expectedItemNumber = record.ItemNumber
         lblValidateItemDescription.Text = record.ItemNumber
         Return True
     End Function

@@ -52,8 +52,8 @@ Partial Public Class frmMain
         RenleTro.Logger.Level = App.Configuration.LogLevel
         RenleTro.Logger.Level = App.Configuration.CWSCommLogLevel
 
-        Call UpdateStatusLabel()
-        Call UpdateStatusLabels()
+        Call UpdateReaderStatusLabel()
+        Call UpdatePrinterStatusLabel()
         Call RefreshStatusDisplay()
 
         'Configure Printer
@@ -190,7 +190,7 @@ Partial Public Class frmMain
             ' method on the UI thread without blocking the worker.
             Me.BeginInvoke(New PrinterControl.ConnectionStatusChangedDelegate(AddressOf OnConnectionStatusChanged), Control, IsConnected)
         Else
-            Call UpdateStatusLabels()
+            Call UpdatePrinterStatusLabel()
             Call UpdateControlButtons()
         End If
     End Sub
