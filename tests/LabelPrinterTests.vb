@@ -89,7 +89,7 @@ Public Class StationFixture
     ''' The station's settings and key files as the tests found them (Nothing where there was none), put
     ''' back when they end.
     ''' </summary>
-    Private ReadOnly Settings() As String = {"LabelPrinter.config", "LabelPrinter.key"}.Select(Function(f) Path.Combine(Sentinels.DatabaseSettings.GetDataFolderPath(), f)).ToArray()
+    Private ReadOnly Settings() As String = {"LabelPrinter.config", "LabelPrinter.key"}.Select(Function(f) Path.Combine(DatabaseSettings.GetDataFolderPath(), f)).ToArray()
     Private ReadOnly KeptSettings()() As Byte = Settings.Select(Function(f) If(File.Exists(f), File.ReadAllBytes(f), Nothing)).ToArray()
 
     Public Sub New()

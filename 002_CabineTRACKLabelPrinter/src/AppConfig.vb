@@ -1,6 +1,5 @@
 Imports System.ComponentModel
 Imports Westwind.Utilities.Configuration
-Imports Sentinels
 
 Public Class AppConfig
 	Inherits AppConfiguration

@@ -5,7 +5,6 @@ Imports RenleTro.CabineTRACK.CALVENEX
 Imports RenleTro.RFID.ThingMagic
 Imports RenleTro.RFID.EPCglobal
 Imports RenleTro.RFID.EPCglobal.TDS
-Imports Sentinels
 
 Partial Public Class frmMain
     Inherits System.Windows.Forms.Form

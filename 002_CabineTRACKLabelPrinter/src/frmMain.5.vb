@@ -2,7 +2,6 @@ Imports System.Data.SqlClient
 Imports System.Text.RegularExpressions
 Imports RenleTro.CabineTRACK.CWS.Comm
 Imports RenleTro.Windows.Forms
-Imports Sentinels
 
 Partial Public Class frmMain
     Inherits System.Windows.Forms.Form

@@ -1,7 +1,6 @@
 Imports CabineTRACK_Label_Printer
 Imports System.IO
 
-Namespace Global.Sentinels
 Module DatabaseSettings
 
     Public Function GetDataFolderPath() As String
@@ -50,4 +49,3 @@ Module DatabaseSettings
     End Function
 
 End Module
-End Namespace
