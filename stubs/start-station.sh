@@ -23,4 +23,4 @@ fi
 mono stubs/CoreServer/$bin/CoreServerStandIn.exe & core=$!
 mono stubs/ZebraPrinter/$bin/ZebraPrinterStandIn.exe 9100 & printer=$!
 trap 'kill $core $printer 2>/dev/null' EXIT
-xvfb-run -a -s "-screen 0 1024x768x24" mono 002_CabineTRACKLabelPrinter/src/$bin/CabineTRACKLabelPrinter.exe "$@"
+xvfb-run -a -s "-screen 0 1024x768x24" mono CabineTRACKLabelPrinter/src/$bin/CabineTRACKLabelPrinter.exe "$@"
