@@ -82,7 +82,7 @@ Public Class BarcodeEngine
         scanners = New SortedList(Of Integer, scanner)
 
         AddHandler cs.BarcodeEvent, AddressOf cs_BarcodeEvent
-        AddHandler cs.PNPEvent, AddressOf cs_GovernorPNPEvent
+        AddHandler cs.PNPEvent, AddressOf cs_PNPEvent
         AddHandler cs.ImageEvent, AddressOf cs_ImageEvent
     End Sub
 
@@ -206,7 +206,6 @@ Public Class BarcodeEngine
 
         Dim cmd As CMDGetDeviceTopology = CMDGetDeviceTopology.Execute()
         Dim topology As ScannerTopology
-        Dim devices() As Integer = New Integer(0) {}
 
         If connected Then
 
@@ -379,7 +378,7 @@ Public Class BarcodeEngine
     ''' Handlers get ScannerConnectionChange before the list is updated, so during the callback
     ''' the list still shows the old state.
     ''' </summary>
-    Private Sub cs_GovernorPNPEvent(ByVal eventType As Short, ByRef pnpData As String)
+    Private Sub cs_PNPEvent(ByVal eventType As Short, ByRef pnpData As String)
         Dim ev As ScannerPNPEvent
 
         Try
