@@ -93,7 +93,7 @@ Public Class CALVENEX96
   ''' <summary>
   ''' One of the letters W, X, T or P, followed by 7 to 12 digits.
   ''' </summary>
-  Private Const PtrnItemRef As String = "[W" & "XTP]" & "[0-9]{7,12}"
+  Private Const PtrnItemRef As String = "[WXTP][0-9]{7,12}"
   ' MfrCode    1-255 => 1-9, 10-99, 100-199, 200-249, 250-255 => [1-9]|[1-9][0-9]|1[0-9][0-9]|2[0-4][0-9]|25[0-5]
   Private Const PtrnMfrCode As String = "([1-9]|[1-9][0-9]|1[0-9][0-9]|2[0-4][0-9]|25[0-5])"
   ' PlantCode  1-31  => 1-9, 10-20, 21-31 => [1-9]|[1-2][0-9]|3[0-1]
@@ -558,7 +558,7 @@ Public Class CALVENEX96
     Try
       Dim TmpEncoding As EPCEncoding = Nothing
 
-      Dim RetVal As Boolean = TryConvertTagHexToEPCEncoding(TagHex, TmpEncoding)
+      TryConvertTagHexToEPCEncoding(TagHex, TmpEncoding)
 
       Return TmpEncoding
     Catch ex As Exception
@@ -573,7 +573,7 @@ Public Class CALVENEX96
       Dim TagHex As String = String.Concat(Gen2PC.ToString("X4"), " ", ArrayEx.AsString(EPCData, "X4", ""))
 
       Dim TmpEncoding As EPCEncoding = Nothing
-      Dim RetVal As Boolean = TryConvertTagHexToEPCEncoding(TagHex, TmpEncoding)
+      TryConvertTagHexToEPCEncoding(TagHex, TmpEncoding)
 
       Return TmpEncoding
     Catch ex As Exception
@@ -586,7 +586,7 @@ Public Class CALVENEX96
     Try
       Dim TmpEncoding As EPCEncoding = Nothing
 
-      Dim RetVal As Boolean = TryConvertRawURIToEPCEncoding(RawURI, TmpEncoding)
+      TryConvertRawURIToEPCEncoding(RawURI, TmpEncoding)
 
       Return TmpEncoding
     Catch ex As Exception
@@ -681,7 +681,7 @@ Public Class CALVENEX96
     Dim AFI As Byte = GetAFIFromGen2PC(Gen2PC)
 
     Try
-      Dim FilterValue As FilterValues = AFIToFilterValue(AFI)
+      AFIToFilterValue(AFI)
     Catch ex As Exception
       Return False
     End Try
@@ -695,7 +695,7 @@ Public Class CALVENEX96
   ''' </summary>
   Public Shared Function IsValidItemNumber(ItemNumber As String) As Boolean
     Try
-      Dim TmpVal As ULong = EncodeItemNumber(ItemNumber)
+      EncodeItemNumber(ItemNumber)
     Catch ex As Exception
       Return False
     End Try
@@ -742,7 +742,7 @@ Public Class CALVENEX96
     Dim RetVal As Boolean = True
 
     Try
-      Dim TmpValue As String = DecodeItemNumber(EncodedItemNumber)
+      DecodeItemNumber(EncodedItemNumber)
       RetVal = True
     Catch ex As Exception
       RetVal = False
@@ -791,24 +791,24 @@ Public Class CALVENEX96
 
     ' Encoding works only on the characters after the alpha letter. The letter is carried
     ' separately in bits 40 and up.
-    Dim ItemNumWithOption1 As String = ItemNumber.Substring(1)
+    Dim NumericPart As String = ItemNumber.Substring(1)
 
-    If (ItemNumWithOption1.Length > 6) Then
+    If (NumericPart.Length > 6) Then
       ' The null check runs before the "0" test below, so a null in that position throws instead
       ' of being rewritten.
-      If AscW(ItemNumWithOption1(1)) = 0 Then
+      If AscW(NumericPart(1)) = 0 Then
         Throw New EPCFieldInvalidException(EncodingScheme, "ItemNumber",
             ItemNumber, "value contains an invalid char")
       End If
 
-      If ItemNumWithOption1(1) = "0"c Then
-        ItemNumWithOption1 = String.Concat("W1", ItemNumWithOption1.Substring(2))
+      If NumericPart(1) = "0"c Then
+        NumericPart = String.Concat("W1", NumericPart.Substring(2))
       End If
     End If
 
     ' When NumericEncoder cannot encode the remainder, this throws instead of returning a partial
     ' value.
-    If Not NumericEncoder.TryEncode(ItemNumWithOption1, EncodedValue) Then
+    If Not NumericEncoder.TryEncode(NumericPart, EncodedValue) Then
       Throw New EPCFieldInvalidException(EncodingScheme, "ItemNumber",
           ItemNumber, "value could not be encoded")
     End If

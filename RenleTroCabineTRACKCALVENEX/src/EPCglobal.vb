@@ -21,7 +21,7 @@ Namespace Global.RenleTro.RFID.EPCglobal.TDS
     ''' standard leaves the other PC bits free.
     ''' </summary>
     Public Shared Function IsValidGen2PC(Gen2PC As UShort) As Boolean
-      Return (Gen2PC >> Gen2PCLengthShift) = 96 \ 16
+      Return (Gen2PC >> Gen2PCLengthShift) = LLRP.TagData.MemoryMap.EpcWordCount
     End Function
 
     ''' <summary>
