@@ -37,7 +37,7 @@ Public Class BarcodeEngineTests
     End Sub
 
     <Fact>
-    Public Sub Job1_OpenListsAttachedScanners_CloseClearsThem()
+    Public Sub OpenListsAttachedScanners_CloseClearsThem()
         Attach("1")
         Attach("2 21 22")
         Assert.Equal(2, engine.Open())
@@ -51,7 +51,7 @@ Public Class BarcodeEngineTests
     End Sub
 
     <Fact>
-    Public Sub Job2_CommandsByID_AnsweredForAttachedScanner_FalseForUnknown()
+    Public Sub CommandsByID_AnsweredForAttachedScanner_FalseForUnknown()
         Attach("1")
         engine.Open()
         Dim commands As Func(Of Integer, Boolean)() = {AddressOf engine.DeviceClaim, AddressOf engine.DeviceRelease,
@@ -62,7 +62,7 @@ Public Class BarcodeEngineTests
     End Sub
 
     <Fact>
-    Public Sub Job3_SetAction_HiddenTemplateGivesNoXml_DriverRefusesIt()
+    Public Sub SetAction_HiddenTemplateGivesNoXml_DriverRefusesIt()
         Attach("1")
         engine.Open()
         Assert.False(engine.SetAction(1, ActionCommand.ThreeShortHigh))
@@ -77,7 +77,7 @@ Public Class BarcodeEngineTests
     <InlineData(USBHostMode.USB_SNAPINoImaging, "XUA-45001-10")>
     <InlineData(USBHostMode.USB_CDCSerialEmulation, "XUA-45001-11")>
     <InlineData(CType(0, USBHostMode), "XUA-45001-10")>
-    Public Sub Job4_ChangeScannerHostMode_SendsTheModesCode(ByVal mode As USBHostMode, ByVal code As String)
+    Public Sub ChangeScannerHostMode_SendsTheModesCode(ByVal mode As USBHostMode, ByVal code As String)
         Attach("1")
         engine.Open()
         Assert.True(engine.ChangeScannerHostMode(1, mode, False, True))
@@ -94,7 +94,7 @@ Public Class BarcodeEngineTests
     End Sub
 
     <Fact>
-    Public Sub Job5_PairingImageRequested_ThenArrivesAsImageEvent()
+    Public Sub PairingImageRequested_ThenArrivesAsImageEvent()
         Dim received As Image = Nothing
         AddHandler engine.ScanToConnectImageRefresh, Sub(sender, img) received = img
         engine.Open()
@@ -112,7 +112,7 @@ Public Class BarcodeEngineTests
     End Sub
 
     <Fact>
-    Public Sub Job6_ScanReachesBarcodeRead_AndDecodes()
+    Public Sub ScanReachesBarcodeRead_AndDecodes()
         Dim from As scanner = Nothing
         Dim data As BarcodeScanData = Nothing
         AddHandler engine.BarcodeRead, Sub(s, b)
@@ -128,7 +128,7 @@ Public Class BarcodeEngineTests
     End Sub
 
     <Fact>
-    Public Sub Job7_PlugAndPlay_ReachesHandlersBeforeTheListChanges()
+    Public Sub PlugAndPlay_ReachesHandlersBeforeTheListChanges()
         Attach("1")
         engine.Open()
         Dim listedDuringEvent As New List(Of Integer)

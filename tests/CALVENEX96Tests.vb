@@ -26,7 +26,7 @@ Public Class CALVENEX96Tests
   End Class
 
   <Fact>
-  Public Sub Job1_BuildParseAndReadFields()
+  Public Sub BuildParseAndReadFields()
     Dim Built As New CALVENEX96(FilterValues.Grouping, ProcessCodes.Finished, "X12345678901", 12, 5, 3, #2/29/2012#, 2, 100)
     Assert.Equal(TagHex, Built.GetTagHex())
     Assert.Equal(TagHex, ParseTagEncodingURI(TagUri).GetTagHex())
@@ -49,7 +49,7 @@ Public Class CALVENEX96Tests
   End Sub
 
   <Fact>
-  Public Sub Job2_ConvertFromHexWordsAndRawUriAndBack()
+  Public Sub ConvertFromHexWordsAndRawUriAndBack()
     Dim Tag As CALVENEX96 = Hex(TagHex)
     Assert.Equal(TagHex, Tag.GetTagHex())
     Assert.Equal(TagHex, Hex(TagHex.Replace(" ", "")).GetTagHex())
@@ -63,7 +63,7 @@ Public Class CALVENEX96Tests
   End Sub
 
   <Fact>
-  Public Sub Job3_ValidatorsAndConversions()
+  Public Sub ValidatorsAndConversions()
     Assert.True(IsValidItemNumber("X12345678901"))
     Assert.True(IsValidStationId(31))
     Assert.False(IsValidPlantCode(32))
@@ -78,7 +78,7 @@ Public Class CALVENEX96Tests
   End Sub
 
   <Fact>
-  Public Sub Job4_CompareAndOrder()
+  Public Sub CompareAndOrder()
     Dim A = Hex("3000 400000005000000001200010"), B = Hex("3000 400000005000000001200011"), C = Hex("3001 000000000000000000000000")
     Dim Tags As New List(Of CALVENEX96) From {C, B, Nothing, A}
     Tags.Sort(AddressOf Compare)
