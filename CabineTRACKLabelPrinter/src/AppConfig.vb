@@ -256,7 +256,7 @@ Public Class AppConfig
 
 		' The data folder must exist before the provider can write the config file into it.
 		If Not IO.Directory.Exists(DatabaseSettings.GetDataFolderPath()) Then
-			Dim dir = IO.Directory.CreateDirectory(DatabaseSettings.GetDataFolderPath())
+			IO.Directory.CreateDirectory(DatabaseSettings.GetDataFolderPath())
 		End If
 
 		' Kept in a field so other code can locate the file. It is set again each time a provider
