@@ -1,4 +1,3 @@
-Imports CabineTRACK_Label_Printer
 Imports System.IO
 
 Module DatabaseSettings
